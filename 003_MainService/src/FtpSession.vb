@@ -1,0 +1,711 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Text
+Imports System.Threading
+
+Friend NotInheritable Class FtpSession
+
+    Private WithEvents objRD As PassiveListener
+
+    Private m_LinkID As Guid
+    Private m_Pool As Dictionary(Of Guid, FtpSession)
+    Private SessionThread As Thread
+    Private m_Sck As Socket
+    Private m_RMT_Sck As Socket
+    Private ByteBuff(8191) As Byte
+    Private RecvLen As Integer
+    Private LastSendTime As Date
+    Private UserID As String
+    Private Password As String
+    Private RMUserID As String
+    Private RMPassword As String
+    Private RMIP As IPEndPoint
+    Private AccountFolder As String
+    Private CurrentDir As String
+    Private LoginCmd As String
+    Private ClientPollCount As Integer
+    Private ServerPollCount As Integer
+    Private PendingDir As String
+    Private FileFilter As String
+    Private FileFilterEnable As Boolean
+    Private FileFilterList() As String
+    Private MaxCount As Integer
+    Private MaxCountPerIP As Integer
+    Private ClosReason As String = "Unknown"
+    Private Const FtpDvr As Integer = 1
+    Private IsCloseLink As Boolean
+    Private RMT_IsClose As Boolean
+    Private DisFL As Boolean = False
+    Private LoginOK As Boolean
+    Private SysNotice As Byte()
+    Private IsBusy As Boolean
+
+    Public Sub New(ByVal _MyPool As Dictionary(Of Guid, FtpSession), ByVal _InSck As Socket, ByVal LinkID As Guid)
+        m_Pool = _MyPool
+        m_Sck = _InSck
+        m_LinkID = LinkID
+    End Sub
+
+    Public Sub Start()
+        SessionThread = New Thread(AddressOf _SessionCore)
+        SessionThread.IsBackground = True
+        SessionThread.Priority = ThreadPriority.BelowNormal
+        SessionThread.Start()
+    End Sub
+
+    Public Sub [Stop]()
+        ClosReason = "FTP Shadow Service Closing / User Kill"
+        Disconnect()
+    End Sub
+
+    Public Sub Disconnect()
+
+        If DisFL = True Then Exit Sub
+        DisFL = True
+
+        PublishEvent(EventClassEnum.Disconnect, ClosReason, m_LinkID)
+
+        If LoginOK = True Then
+            LoginOK = False
+            ServiceHost._userServer.RemoveUser(m_LinkID)
+        End If
+
+        Try
+
+            If m_Pool.ContainsKey(m_LinkID) Then
+                m_Pool.Remove(m_LinkID)
+            End If
+
+            Try
+                SessionThread.Abort()
+            Catch ex As Exception
+
+            End Try
+
+            Try
+                If m_Sck IsNot Nothing Then
+                    If IsCloseLink = False Then
+                        m_Sck.Shutdown(SocketShutdown.Both)
+                    End If
+                    m_Sck.Close()
+                End If
+            Catch ex As Exception
+
+            Finally
+                m_Sck = Nothing
+            End Try
+
+            Try
+                If m_RMT_Sck IsNot Nothing Then
+                    If RMT_IsClose = False Then
+                        m_RMT_Sck.Shutdown(SocketShutdown.Both)
+                    End If
+                    m_RMT_Sck.Close()
+                End If
+            Catch ex As Exception
+
+            Finally
+                m_RMT_Sck = Nothing
+            End Try
+
+            ByteBuff = Nothing
+
+        Catch ex As Exception
+
+        Finally
+            SessionThread = Nothing
+        End Try
+
+    End Sub
+
+    Private Sub _RestartHost()
+
+        If DisFL = True Then
+            Exit Sub
+        End If
+        Dim RestThr As Thread
+        RestThr = New Thread(AddressOf Disconnect)
+        RestThr.Start()
+    End Sub
+
+    Private Sub _SessionCore()
+
+        Dim RMT_IP As IPEndPoint
+        Dim Verb As String
+        Dim CmdLine As String
+        Dim LowerCmd As String
+        Dim BindIP As IPAddress
+        Dim IsReadOnly As Boolean
+        Dim MapDataPort As Boolean
+        Dim NewPath As String
+        Dim StoredPassword As String
+        Dim ReplyParts As String()
+        Dim PwdBuff As Byte()
+        Dim PasvEP As IPEndPoint
+        Dim PasvReply As String
+        Dim EndPos As Integer
+        Dim StartPos As Integer
+        Dim PasvBuff As Byte()
+        Dim PortEP As IPEndPoint
+        Dim ClientEP As IPEndPoint
+        Dim PortBuff As Byte()
+        Dim PathBuff As Byte()
+        Dim FileName As String
+        Dim CmdBuff As Byte()
+
+        Try
+            RMT_IP = CType(m_Sck.RemoteEndPoint, IPEndPoint)
+
+            PublishEvent(EventClassEnum.Connect, "FTP Command Port: " + RMT_IP.ToString, m_LinkID)
+
+            m_Sck.Send(Broadcaster.Welcome, SocketFlags.None)
+            LastSendTime = Now.AddSeconds(30)
+
+            ' USER
+            Do While m_Sck.Available = 0
+                Thread.Sleep(200)
+                If LastSendTime < Now Then
+                    ClosReason = "Timeout"
+                    _RestartHost()
+                    Exit Sub
+                End If
+            Loop
+
+            RecvLen = m_Sck.Receive(ByteBuff, Math.Min(8192, m_Sck.Available), SocketFlags.None)
+            LoginCmd = Encoding.Default.GetString(ByteBuff, 0, RecvLen - 2)
+
+            If Left(LCase(LoginCmd), 4) <> "user" Then
+                ClosReason = "Client Command Error."
+                PublishEvent(EventClassEnum.Login_Failed, "Client Command Error.", m_LinkID)
+                _RestartHost()
+                Exit Sub
+            End If
+
+            UserID = Mid(LoginCmd, 6)
+
+            StoredPassword = StoreFactory.Store.GetPassword(UserID)
+            If StoredPassword = "" Then
+                m_Sck.Send(Broadcaster.LoginFailed, SocketFlags.None)
+                ClosReason = "User not found. User:" + UserID
+                _RestartHost()
+                Exit Sub
+            End If
+
+            If StoredPassword.StartsWith("=") Then
+                SysNotice = Broadcaster.LoginOKNotice
+            Else
+                m_Sck.Send(IIf(ServerOptions.PasswordEncrypted, Broadcaster.NeedPasswordEncrypted, Broadcaster.NeedPassword), SocketFlags.None)
+                LastSendTime = Now.AddSeconds(30)
+
+                ' PASS
+                Do While m_Sck.Available = 0
+                    Thread.Sleep(200)
+                    If LastSendTime < Now Then
+                        ClosReason = "Timeout"
+                        _RestartHost()
+                        Exit Sub
+                    End If
+                Loop
+
+                RecvLen = m_Sck.Receive(ByteBuff, Math.Min(8192, m_Sck.Available), SocketFlags.None)
+                LoginCmd = Encoding.Default.GetString(ByteBuff, 0, RecvLen - 2)
+
+                If Left(LCase(LoginCmd), 4) <> "pass" Then
+                    m_Sck.Send(Broadcaster.LoginFailed, SocketFlags.None)
+                    _RestartHost()
+                    Exit Sub
+                End If
+
+                Password = Mid(LoginCmd, 6)
+
+                If IIf(ServerOptions.PasswordEncrypted, StoreFactory.Store.EncryptPassword(Password) <> StoredPassword, Password <> "PASSWORD_PLACEHOLDER") Then
+                    IpBlocker.RecordPasswordTry(RMT_IP.Address)
+                    ClosReason = "Login Failed"
+                    PublishEvent(EventClassEnum.Login_Failed, "UserID:" + UserID + "; WrongPassword", m_LinkID)
+                    m_Sck.Send(Broadcaster.LoginFailed, SocketFlags.None)
+                    _RestartHost()
+                    Exit Sub
+                End If
+
+                SysNotice = Broadcaster.LoginOK
+            End If
+
+            If Not StoreFactory.Store.GetUserInfo(UserID, RMIP, RMUserID, RMPassword, AccountFolder, FileFilter, IsReadOnly, MapDataPort, MaxCount, MaxCountPerIP, BindIP) Then
+                ClosReason = "Cannot read info from database."
+                PublishEvent(EventClassEnum.Login_Failed, "Cannot read info from database. UserID:" + UserID, m_LinkID)
+                m_Sck.Send(Broadcaster.ServiceError, SocketFlags.None)
+                _RestartHost()
+                Exit Sub
+            End If
+
+            If FileFilter <> "" Then
+                FileFilterEnable = True
+                FileFilterList = FileFilter.ToLower.Split(";"c)
+            Else
+                FileFilterEnable = False
+            End If
+
+            If MaxCount > 0 Then
+                If ServiceHost._userServer.GetCount(UserID) >= MaxCount Then
+                    IpBlocker.RecordLinkTry(RMT_IP.Address)
+                    Thread.Sleep(1000)
+                    ClosReason = "MaxCount reached."
+                    PublishEvent(EventClassEnum.Login_Limited, "MaxCount reached. UserID:" + UserID, m_LinkID)
+                    m_Sck.Send(Broadcaster.MaxCountReached, SocketFlags.None)
+                    _RestartHost()
+                    Exit Sub
+                End If
+            End If
+
+            If MaxCountPerIP > 0 Then
+                If ServiceHost._userServer.GetCountPerIP(UserID, RMT_IP.Address) >= MaxCountPerIP Then
+                    IpBlocker.RecordLinkTry(RMT_IP.Address)
+                    Thread.Sleep(1000)
+                    ClosReason = "MaxCountPerIP reached."
+                    PublishEvent(EventClassEnum.Login_Limited, "MaxCountPerIP reached. UserID:" + UserID + "; IP:" + RMT_IP.Address.ToString, m_LinkID)
+                    m_Sck.Send(Broadcaster.MaxCountPerIPReached, SocketFlags.None)
+                    _RestartHost()
+                    Exit Sub
+                End If
+            End If
+
+            PublishEvent(EventClassEnum.Login, "UserID:" + UserID, m_LinkID)
+            ServiceHost._userServer.AddUser(m_LinkID, UserID, RMT_IP.Address)
+            LoginOK = True
+
+            Try
+                m_RMT_Sck = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
+                m_RMT_Sck.Bind(New IPEndPoint(BindIP, 0))
+                m_RMT_Sck.Connect(RMIP)
+            Catch ex As Exception
+                ClosReason = "Cannot connect to the target server."
+                PublishEvent(EventClassEnum.RemoteConnect_Failed, "Cannot connect to the target server. Server:" + SettingExchange.ServiceIP, m_LinkID)
+                _RestartHost()
+                Exit Sub
+            End Try
+
+            LastSendTime = Now.AddSeconds(30)
+
+            ' Target server welcome
+            Do While m_RMT_Sck.Available = 0
+                Thread.Sleep(200)
+                If LastSendTime < Now Then
+                    ClosReason = "Timeout"
+                    _RestartHost()
+                    Exit Sub
+                End If
+            Loop
+
+            RecvLen = m_RMT_Sck.Receive(ByteBuff, Math.Min(8192, m_RMT_Sck.Available), SocketFlags.None)
+
+            If RecvLen > 2 Then
+                If Not (ByteBuff(0) = 50 And ByteBuff(1) = 50 And ByteBuff(2) = 48) Then
+                    ClosReason = "Target server response error."
+                    PublishEvent(EventClassEnum.RemoteConnect_Failed, "Target server response error. Server:" + SettingExchange.ServiceIP, m_LinkID)
+                    m_Sck.Send(ByteBuff, RecvLen, SocketFlags.None)
+                    Thread.Sleep(200)
+                    _RestartHost()
+                    Exit Sub
+                End If
+            End If
+
+            Thread.Sleep(200)
+
+            Do While m_RMT_Sck.Available > 0
+                m_RMT_Sck.Receive(ByteBuff, Math.Min(8192, m_RMT_Sck.Available), SocketFlags.None)
+                Thread.Sleep(200)
+            Loop
+
+            m_RMT_Sck.Send(Encoding.Default.GetBytes("USER " + RMUserID.ToString + vbCrLf))
+            LastSendTime = Now.AddSeconds(30)
+
+            Do While m_RMT_Sck.Available = 0
+                Thread.Sleep(200)
+                If LastSendTime < Now Then
+                    ClosReason = "Timeout"
+                    _RestartHost()
+                    Exit Sub
+                End If
+            Loop
+
+            RecvLen = m_RMT_Sck.Receive(ByteBuff, Math.Min(8192, m_RMT_Sck.Available), SocketFlags.None)
+
+            If RecvLen > 2 AndAlso ByteBuff(0) = 51 AndAlso ByteBuff(1) = 51 AndAlso ByteBuff(2) = 49 Then
+
+                m_RMT_Sck.Send(Encoding.Default.GetBytes("PASS " + RMPassword.ToString + vbCrLf))
+                LastSendTime = Now.AddSeconds(30)
+
+                Do While m_RMT_Sck.Available = 0
+                    Thread.Sleep(200)
+                    If LastSendTime < Now Then
+                        ClosReason = "Timeout"
+                        _RestartHost()
+                        Exit Sub
+                    End If
+                Loop
+
+                RecvLen = m_RMT_Sck.Receive(ByteBuff, Math.Min(8192, m_RMT_Sck.Available), SocketFlags.None)
+
+                If Not (RecvLen > 2 AndAlso ByteBuff(0) = 50 AndAlso ByteBuff(1) = 51 AndAlso ByteBuff(2) = 48) Then
+                    ClosReason = "Target server login failed."
+                    PublishEvent(EventClassEnum.RemoteLogin_Failed, "Target server login failed. Server:" + SettingExchange.ServiceIP, m_LinkID)
+                    m_Sck.Send(Broadcaster.LoginFailed, SocketFlags.None)
+                    Thread.Sleep(200)
+                    _RestartHost()
+                    Exit Sub
+                End If
+
+            ElseIf Not (RecvLen > 2 AndAlso ByteBuff(0) = 50 AndAlso ByteBuff(1) = 51 AndAlso ByteBuff(2) = 48) Then
+                ClosReason = "Target server login failed."
+                PublishEvent(EventClassEnum.RemoteLogin_Failed, "Target server login failed. Server:" + SettingExchange.ServiceIP, m_LinkID)
+                m_Sck.Send(Broadcaster.LoginFailed, SocketFlags.None)
+                Thread.Sleep(200)
+                _RestartHost()
+                Exit Sub
+            End If
+
+            PublishEvent(EventClassEnum.RemoteLogin, "Target server login OK. Server:" + SettingExchange.ServiceIP + "; UserID:" + RMUserID, m_LinkID)
+            Thread.Sleep(200)
+
+            Do While m_RMT_Sck.Available > 0
+                RecvLen = m_RMT_Sck.Receive(ByteBuff, Math.Min(8192, m_RMT_Sck.Available), SocketFlags.None)
+                m_Sck.Send(ByteBuff, RecvLen, SocketFlags.None)
+                Thread.Sleep(200)
+            Loop
+
+            m_Sck.Send(SysNotice, SocketFlags.None)
+            m_RMT_Sck.Send(Encoding.Default.GetBytes("CWD " + AccountFolder + vbCrLf), SocketFlags.None)
+            LastSendTime = Now.AddSeconds(30)
+
+            Do While m_RMT_Sck.Available = 0
+                Thread.Sleep(200)
+                If LastSendTime < Now Then
+                    ClosReason = "Timeout"
+                    _RestartHost()
+                    Exit Sub
+                End If
+            Loop
+
+            RecvLen = m_RMT_Sck.Receive(ByteBuff, Math.Min(8192, m_RMT_Sck.Available), SocketFlags.None)
+
+            If Not (RecvLen > 2 AndAlso ByteBuff(0) = 50 AndAlso ByteBuff(1) = 53 AndAlso ByteBuff(2) = 48) Then
+                m_Sck.Send(Broadcaster.ServiceError, SocketFlags.None)
+                Thread.Sleep(200)
+                ClosReason = "Target server response error."
+                _RestartHost()
+                Exit Sub
+            End If
+
+            Do
+
+                ' Target server side
+                If m_RMT_Sck.Available <> 0 Then
+
+                    ServerPollCount = 0
+                    IsBusy = True
+
+                    RecvLen = m_RMT_Sck.Receive(ByteBuff, Math.Min(8192, m_RMT_Sck.Available), SocketFlags.None)
+
+                    If RecvLen > 2 AndAlso ByteBuff(0) = 50 AndAlso ByteBuff(1) = 53 AndAlso ByteBuff(2) = 48 Then
+                        If PendingDir <> "" Then
+                            CurrentDir = PathUtils.ResolveWildcardPath(PendingDir, AccountFolder, CurrentDir)
+                        End If
+                        RecvLen = Broadcaster.CwdOK.Length
+                        Array.Copy(Broadcaster.CwdOK, ByteBuff, RecvLen)
+                    End If
+
+                    PendingDir = ""
+
+                    If RecvLen > 2 AndAlso ByteBuff(0) = 50 AndAlso ByteBuff(1) = 53 AndAlso ByteBuff(2) = 55 Then
+
+                        ReplyParts = Encoding.Default.GetString(ByteBuff, 0, RecvLen - 2).Split(""""c)
+                        CurrentDir = ReplyParts(1)
+                        ReplyParts(1) = PathUtils.GetPathSuffix(ReplyParts(1), AccountFolder.Length)
+
+                        If ReplyParts(1) = "*" Then
+
+                            m_RMT_Sck.Send(Encoding.Default.GetBytes("CWD " + AccountFolder + vbCrLf), SocketFlags.None)
+                            LastSendTime = Now.AddSeconds(30)
+
+                            Do While m_RMT_Sck.Available = 0
+                                Thread.Sleep(200)
+                                If LastSendTime < Now Then
+                                    ClosReason = "Timeout"
+                                    _RestartHost()
+                                    Exit Sub
+                                End If
+                            Loop
+
+                            RecvLen = m_RMT_Sck.Receive(ByteBuff, Math.Min(8192, m_RMT_Sck.Available), SocketFlags.None)
+
+                            If Not (RecvLen > 2 AndAlso ByteBuff(0) = 50 AndAlso ByteBuff(1) = 53 AndAlso ByteBuff(2) = 48) Then
+                                m_Sck.Send(Broadcaster.ServiceError, SocketFlags.None)
+                                Thread.Sleep(200)
+                                ClosReason = "Target server response error."
+                                _RestartHost()
+                                Exit Sub
+                            End If
+
+                            CurrentDir = AccountFolder
+                            RecvLen = Broadcaster.PwdRoot.Length
+                            Array.Copy(Broadcaster.PwdRoot, ByteBuff, RecvLen)
+
+                        Else
+                            PwdBuff = Encoding.Default.GetBytes(ReplyParts(0) + """" + ReplyParts(1) + """" + ReplyParts(2) + vbCrLf)
+                            RecvLen = PwdBuff.Length
+                            Array.Copy(PwdBuff, ByteBuff, RecvLen)
+                            PwdBuff = Nothing
+                        End If
+
+                        ReplyParts = Nothing
+
+                    End If
+
+                    If RecvLen > 2 AndAlso ByteBuff(0) = 53 AndAlso ByteBuff(1) = 53 AndAlso ByteBuff(2) = 48 Then
+                        RecvLen = Broadcaster.FileUnavailable.Length
+                        Array.Copy(Broadcaster.FileUnavailable, ByteBuff, RecvLen)
+                    End If
+
+                    If RecvLen > 2 AndAlso ByteBuff(0) = 53 AndAlso ByteBuff(1) = 53 AndAlso ByteBuff(2) = 51 Then
+                        RecvLen = Broadcaster.FileNameNotAllowed.Length
+                        Array.Copy(Broadcaster.FileNameNotAllowed, ByteBuff, RecvLen)
+                    End If
+
+                    If MapDataPort = True Then
+                        If RecvLen > 2 AndAlso ByteBuff(0) = 50 AndAlso ByteBuff(1) = 50 AndAlso ByteBuff(2) = 55 Then
+
+                            '"Entering Passive Mode"
+                            PasvReply = Encoding.Default.GetString(ByteBuff, 0, RecvLen)
+                            StartPos = PasvReply.IndexOf("(") + 1
+                            EndPos = PasvReply.IndexOf(")", StartPos)
+
+                            objRD = New PassiveListener
+                            PasvEP = objRD.Start()
+
+                            If objRD.Connect(IpEndPointHelper.ParseEndPoint(PasvReply.Substring(StartPos, EndPos - StartPos), CType(m_RMT_Sck.RemoteEndPoint, IPEndPoint)), CType(m_RMT_Sck.LocalEndPoint, IPEndPoint)) Then
+                                CmdLine = "227 Entering Passive Mode (" + IpEndPointHelper.FormatEndPoint(PasvEP, SettingExchange.ServiceIP, CType(m_Sck.LocalEndPoint, IPEndPoint)) + ")." + vbCrLf
+                                PasvBuff = Encoding.Default.GetBytes(CmdLine)
+                                RecvLen = PasvBuff.Length
+                                Array.Copy(PasvBuff, ByteBuff, RecvLen)
+                                PasvBuff = Nothing
+                            Else
+                                objRD.Stop()
+                                objRD = Nothing
+                                m_Sck.Send(Broadcaster.DataLinkFailed, Broadcaster.DataLinkFailed.Length, SocketFlags.None)
+                                GoTo NextLoop
+                            End If
+
+                        End If
+                    End If
+
+                    m_Sck.Send(ByteBuff, RecvLen, SocketFlags.None)
+
+                ElseIf m_RMT_Sck.Poll(10, SelectMode.SelectRead) = True Then
+
+                    IsBusy = True
+                    If ServerPollCount >= 1 Then
+                        RMT_IsClose = True
+                        ClosReason = "Server side link closed."
+                        _RestartHost()
+                        Exit Sub
+                    End If
+                    ServerPollCount += 1
+
+                Else
+                    ServerPollCount = 0
+                End If
+
+                ' Client side
+                If m_Sck.Available = 0 Then
+
+                    If m_Sck.Poll(10, SelectMode.SelectRead) = True Then
+                        IsBusy = True
+                        If ClientPollCount >= 1 Then
+                            IsCloseLink = True
+                            ClosReason = "Client side link closed."
+                            _RestartHost()
+                            Exit Sub
+                        End If
+                        ClientPollCount += 1
+                    Else
+                        ClientPollCount = 0
+                    End If
+
+                Else
+
+                    ClientPollCount = 0
+                    IsBusy = True
+
+                    RecvLen = m_Sck.Receive(ByteBuff, Math.Min(8192, m_Sck.Available), SocketFlags.None)
+                    CmdLine = Encoding.Default.GetString(ByteBuff, 0, RecvLen - 2)
+                    LowerCmd = LCase(CmdLine)
+
+                    If Left(LowerCmd, 9) = "site pswd" Then
+                        m_Sck.Send(Broadcaster.SitePswdReply, SocketFlags.None)
+
+                    ElseIf Left(LowerCmd, 4) = "rein" Then
+                        m_Sck.Send(Broadcaster.CommandNotAllowed, SocketFlags.None)
+
+                    ElseIf Left(LowerCmd, 4) = "acct" Then
+                        m_Sck.Send(Broadcaster.CommandNotAllowed, SocketFlags.None)
+
+                    ElseIf Left(LowerCmd, 4) = "smnt" Then
+                        m_Sck.Send(Broadcaster.CommandNotAllowed, SocketFlags.None)
+
+                    ElseIf Left(LowerCmd, 4) = "nlst" Then
+                        m_Sck.Send(Broadcaster.CommandNotAllowed, SocketFlags.None)
+
+                    ElseIf Left(LowerCmd, 7) = "stat -l" Then
+                        m_Sck.Send(Broadcaster.CommandNotAllowed, SocketFlags.None)
+
+                    ElseIf MapDataPort = True AndAlso Left(LowerCmd, 7) = "site ip" Then
+                        m_Sck.Send(Broadcaster.CommandNotAllowed, SocketFlags.None)
+
+                    ElseIf LowerCmd = "quit" OrElse LowerCmd = "abor" Then
+                        m_RMT_Sck.Send(ByteBuff, RecvLen, SocketFlags.None)
+                        ClosReason = "User Quit"
+                        IsCloseLink = True
+                        RMT_IsClose = True
+                        _RestartHost()
+                        Exit Sub
+
+                    Else
+
+                        Verb = Trim(Left(LowerCmd, 4))
+
+                        If Verb = "cwd" Then
+                            PendingDir = Mid(CmdLine, 5)
+                        End If
+
+                        If MapDataPort = True AndAlso Verb = "port" Then
+
+                            ClientEP = IpEndPointHelper.ParseEndPoint(Mid(CmdLine, 6), CType(m_Sck.RemoteEndPoint, IPEndPoint))
+
+                            If objRD IsNot Nothing Then
+                                objRD.Stop()
+                            End If
+
+                            objRD = New PassiveListener
+                            PortEP = objRD.Start()
+
+                            If Not objRD.Connect(ClientEP, CType(m_RMT_Sck.LocalEndPoint, IPEndPoint)) Then
+                                objRD.Stop()
+                                objRD = Nothing
+                                m_Sck.Send(Broadcaster.DataLinkFailed, Broadcaster.DataLinkFailed.Length, SocketFlags.None)
+                                GoTo NextLoop
+                            End If
+
+                            CmdLine = "PORT " + IpEndPointHelper.FormatEndPoint(PortEP, SettingExchange.ServiceIP, CType(m_Sck.LocalEndPoint, IPEndPoint)) + vbCrLf
+                            PortBuff = Encoding.Default.GetBytes(CmdLine)
+                            RecvLen = PortBuff.Length
+                            Array.Copy(PortBuff, ByteBuff, RecvLen)
+                            PortBuff = Nothing
+
+                        End If
+
+                        If Verb = "cwd" OrElse Verb = "rmd" OrElse Verb = "mkd" OrElse (Verb = "list" AndAlso CmdLine.Length > 5) OrElse (Verb = "stat" AndAlso CmdLine.Length > 5) Then
+
+                            If IsReadOnly = True AndAlso (Verb = "rmd" OrElse Verb = "mkd") Then
+                                m_Sck.Send(Broadcaster.PermissionDenied, Broadcaster.PermissionDenied.Length, SocketFlags.None)
+                                GoTo NextLoop
+                            End If
+
+                            NewPath = PathUtils.ResolveWildcardPath(Mid(CmdLine, 5), AccountFolder, CurrentDir)
+                            If NewPath = "*" Then
+                                ClosReason = "Directory converting error."
+                                _RestartHost()
+                                Exit Sub
+                            End If
+
+                            CmdLine = Verb + " " + NewPath + vbCrLf
+                            PathBuff = Encoding.Default.GetBytes(CmdLine)
+                            RecvLen = PathBuff.Length
+                            Array.Copy(PathBuff, ByteBuff, RecvLen)
+                            PathBuff = Nothing
+
+                        End If
+
+                        If Verb = "stor" OrElse Verb = "rnto" OrElse Verb = "stou" OrElse Verb = "appe" Then
+
+                            If FileFilterEnable = True Then
+
+                                If IsReadOnly = True Then
+                                    m_Sck.Send(Broadcaster.PermissionDenied, Broadcaster.PermissionDenied.Length, SocketFlags.None)
+                                    GoTo NextLoop
+                                End If
+
+                                FileName = RTrim(CmdLine.ToLower.Replace("""", "").Replace("'", ""))
+
+                                For Each FileExt As String In FileFilterList
+                                    If FileExt <> "" AndAlso FileName.EndsWith(FileExt) Then
+                                        m_Sck.Send(Broadcaster.FileTypeDenied, Broadcaster.FileTypeDenied.Length, SocketFlags.None)
+                                        GoTo NextLoop
+                                    End If
+                                Next
+
+                            End If
+
+                        End If
+
+                        If Verb = "retr" OrElse Verb = "appe" OrElse Verb = "dele" OrElse Verb = "stor" OrElse Verb = "stou" OrElse Verb = "rnfr" OrElse Verb = "rnto" OrElse Verb = "xcrc" Then
+
+                            If IsReadOnly = True AndAlso (Verb = "dele" OrElse Verb = "stor" OrElse Verb = "stou" OrElse Verb = "rnfr" OrElse Verb = "rnto" OrElse Verb = "appe") Then
+                                m_Sck.Send(Broadcaster.PermissionDenied, Broadcaster.PermissionDenied.Length, SocketFlags.None)
+                                GoTo NextLoop
+                            End If
+
+                            NewPath = PathUtils.ResolveWildcardPath(Mid(CmdLine, 6), AccountFolder, CurrentDir)
+                            If NewPath = "*" Then
+                                ClosReason = "Directory converting error."
+                                _RestartHost()
+                                Exit Sub
+                            End If
+
+                            CmdLine = Verb + " " + NewPath + vbCrLf
+                            CmdBuff = Encoding.Default.GetBytes(CmdLine)
+                            RecvLen = CmdBuff.Length
+                            Array.Copy(CmdBuff, ByteBuff, RecvLen)
+                            CmdBuff = Nothing
+
+                        End If
+
+                        If Verb = "cdup" Then
+                            PendingDir = ".."
+                        End If
+
+                        m_RMT_Sck.Send(ByteBuff, RecvLen, SocketFlags.None)
+
+                    End If
+
+                End If
+
+NextLoop:
+                If IsBusy = True Then
+                    IsBusy = False
+                Else
+                    Thread.Sleep(100)
+                End If
+
+            Loop
+
+        Catch ex As Exception
+            _RestartHost()
+        Finally
+            If objRD IsNot Nothing Then
+                objRD.Stop()
+                objRD = Nothing
+            End If
+        End Try
+
+    End Sub
+
+    Private Sub objRD_Closed() Handles objRD.Closed
+        objRD = Nothing
+    End Sub
+
+    Private Sub objRD_Failed() Handles objRD.Failed
+        objRD.Stop()
+        objRD = Nothing
+    End Sub
+
+End Class
