@@ -183,7 +183,7 @@ Friend NotInheritable Class FtpSession
 
             UserID = Mid(LoginCmd, 6)
 
-            StoredPassword = StoreFactory.Store.GetPassword(UserID)
+            StoredPassword = StoreFactory.Store.GetPasswordHash(UserID)
             If StoredPassword = "" Then
                 m_Sck.Send(Broadcaster.LoginFailed, SocketFlags.None)
                 ClosReason = "User not found. User:" + UserID
@@ -218,7 +218,7 @@ Friend NotInheritable Class FtpSession
 
                 Password = Mid(LoginCmd, 6)
 
-                If IIf(ServerOptions.PasswordEncrypted, StoreFactory.Store.EncryptPassword(Password) <> StoredPassword, Password <> "PASSWORD_PLACEHOLDER") Then
+                If IIf(ServerOptions.PasswordEncrypted, StoreFactory.Store.HashPassword(Password) <> StoredPassword, Password <> "PASSWORD_PLACEHOLDER") Then
                     IpBlocker.RecordPasswordTry(RMT_IP.Address)
                     ClosReason = "Login Failed"
                     PublishEvent(EventClassEnum.Login_Failed, "UserID:" + UserID + "; WrongPassword", m_LinkID)
@@ -230,7 +230,7 @@ Friend NotInheritable Class FtpSession
                 SysNotice = Broadcaster.LoginOK
             End If
 
-            If Not StoreFactory.Store.GetUserInfo(UserID, RMIP, RMUserID, RMPassword, AccountFolder, FileFilter, IsReadOnly, MapDataPort, MaxCount, MaxCountPerIP, BindIP) Then
+            If Not StoreFactory.Store.LoadAccount(UserID, RMIP, RMUserID, RMPassword, AccountFolder, FileFilter, IsReadOnly, MapDataPort, MaxCount, MaxCountPerIP, BindIP) Then
                 ClosReason = "Cannot read info from database."
                 PublishEvent(EventClassEnum.Login_Failed, "Cannot read info from database. UserID:" + UserID, m_LinkID)
                 m_Sck.Send(Broadcaster.ServiceError, SocketFlags.None)
