@@ -1,0 +1,20 @@
+Imports MainService
+
+''' <summary>
+''' The service started and stopped through Module_Interface, as both hosts do.
+''' </summary>
+Public Class ServiceTests
+    <Fact>
+    Public Sub StartServesWelcomeAndStopClosesThePort()
+        Dim Port As Integer
+        Using Service As New ProxyService
+            Port = Service.Port
+            Using Client As FtpClient = Service.Connect()
+                Assert.EndsWith("220 You are welcome.", Client.Welcome)
+            End Using
+            Assert.True(Module_Interface.Service_Status)
+        End Using
+        Assert.False(Module_Interface.Service_Status)
+        Assert.False(CanConnect(Port))
+    End Sub
+End Class
