@@ -395,6 +395,7 @@ Friend NotInheritable Class FtpSession
                 _RestartHost()
                 Exit Sub
             End If
+            CurrentDir = AccountFolder
 
             Do
 
@@ -408,7 +409,7 @@ Friend NotInheritable Class FtpSession
 
                     If RecvLen > 2 AndAlso ByteBuff(0) = 50 AndAlso ByteBuff(1) = 53 AndAlso ByteBuff(2) = 48 Then
                         If PendingDir <> "" Then
-                            CurrentDir = PathUtils.ResolveWildcardPath(PendingDir, AccountFolder, CurrentDir)
+                            CurrentDir = PathUtils.ResolveWildcardPath(PendingDir & "/", AccountFolder, CurrentDir)
                         End If
                         RecvLen = Broadcaster.CwdOK.Length
                         Array.Copy(Broadcaster.CwdOK, ByteBuff, RecvLen)

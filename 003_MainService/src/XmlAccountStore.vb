@@ -92,6 +92,7 @@ Friend NotInheritable Class XmlAccountStore
                 .Rows.Remove(searchRow(0))
                 Write()
                 Return_ = True
+                IpWhitelist.Reload()
             End With
         Catch ex As Exception
         End Try
@@ -111,6 +112,7 @@ Jumper:         Dim NewRow As DataRow = .NewRow
                 .Rows.Add(NewRow)
                 Write()
                 Return_ = True
+                IpWhitelist.Reload()
             End With
         Catch ex As Exception
         End Try
