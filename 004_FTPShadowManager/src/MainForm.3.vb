@@ -154,11 +154,15 @@ Partial Public Class MainForm
 
     Private Sub Link_SettingGetSetting_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles Link_SettingGetSetting.LinkClicked
         Try
-            RemotingObject.Setting_Get(ComboBox_SQLServiceMode.SelectedIndex, _
-                Text_SettingDBCnnStr.Text, _
+            ' The mode is set before the text: choosing a mode puts that mode's default text in the box.
+            Dim DBMode As Integer, DBString As String = ""
+            RemotingObject.Setting_Get(DBMode, _
+                DBString, _
                 Text_SettingServiceIP.Text, _
                 Numeric_SettingServicePort.Value, _
                 Text_SettingWelcomeText.Text)
+            ComboBox_SQLServiceMode.SelectedIndex = DBMode
+            Text_SettingDBCnnStr.Text = DBString
         Catch
             MsgBox(STR_ErrorInRemoting)
             End
