@@ -12,15 +12,15 @@ Public Class RemotingTests
 
     ''' <summary>
     ''' Mono's IPAddress.Any and IPAddress.Loopback do not serialize, so the calls take parsed addresses, as the manager's do.
-    ''' The host's side once (a channel and the well-known object), then the manager's side.
+    ''' The host's side once (a channel and the well-known object), then the manager's side, to this host or to the one at HostPort.
     ''' </summary>
-    Private Shared Function Manager(Optional ByVal Authenticate As Boolean = True) As ManagementInterface.ManagementInterface
+    Friend Shared Function Manager(Optional ByVal Authenticate As Boolean = True, Optional ByVal HostPort As Integer = 0) As ManagementInterface.ManagementInterface
         If RemotingPort = 0 Then
             RemotingPort = FreePort()
             ChannelServices.RegisterChannel(New TcpChannel(RemotingPort), False)
             RemotingConfiguration.RegisterWellKnownServiceType(GetType(FTPShadowConsoleService.Class_RemotingServer), "FTPShadow2", WellKnownObjectMode.Singleton)
         End If
-        Dim RemotingObject As ManagementInterface.ManagementInterface = Activator.GetObject(GetType(ManagementInterface.ManagementInterface), "tcp://localhost:" & RemotingPort & "/FTPShadow2")
+        Dim RemotingObject As ManagementInterface.ManagementInterface = Activator.GetObject(GetType(ManagementInterface.ManagementInterface), "tcp://localhost:" & If(HostPort = 0, RemotingPort, HostPort) & "/FTPShadow2")
         Assert.Equal(Authenticate, RemotingObject.AuthData(If(Authenticate, "AuthKey", "another key")))
         Return RemotingObject
     End Function
