@@ -230,3 +230,36 @@ Public NotInheritable Class FtpClient
         Client.Close()
     End Sub
 End Class
+
+''' <summary>
+''' The SQL Server stand-in (stubs/tds_sqlite.py) on a free loopback port, with a new database made
+''' from the shipped schema.
+''' </summary>
+Public NotInheritable Class SqlServerStandIn
+    Implements IDisposable
+    Public ReadOnly Port As Integer = FreePort()
+    Private ReadOnly Server As Process
+
+    Public Sub New()
+        Dim Root As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(SqlServerStandIn).Assembly.Location), "..", "..", "..", ".."))
+        Dim Start As New ProcessStartInfo("/usr/bin/python3", String.Format("{0} {1} {2} {3}", Path.Combine(Root, "stubs", "tds_sqlite.py"), Port, Path.Combine(NewFolder(), "FTPShadowDatabase.sqlite"), Path.Combine(Root, "003_MainService", "src", "FTPShadowDatabase.sql")))
+        Start.UseShellExecute = False
+        Start.RedirectStandardOutput = True
+        Start.RedirectStandardError = True
+        Server = Process.Start(Start)
+        Server.BeginOutputReadLine()
+        Server.BeginErrorReadLine()
+        Assert.True(WaitFor(Function() CanConnect(Port)), "the SQL Server stand-in did not start")
+    End Sub
+
+    Public ReadOnly Property ConnectionString As String
+        Get
+            Return "Data Source=127.0.0.1," & Port & ";User ID=sa;Password=x"
+        End Get
+    End Property
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Server.Kill()
+        Server.WaitForExit()
+    End Sub
+End Class
