@@ -80,7 +80,7 @@ Public Class ProxyTests
                 Assert.False(File.Exists(Path.Combine(Home, "stored.txt")))
             End Using
             ' A path above the home path ends the session instead of leaving the home path.
-            For Each Command As String In {"CWD ..", "RETR ../outside.txt", "LIST /.."}
+            For Each Command As String In {"CWD ..", "CDUP", "RETR ../outside.txt", "LIST /.."}
                 Using Client As FtpClient = Service.Login("alice", "pw")
                     Assert.Null(Client.Send(Command))
                 End Using
@@ -170,6 +170,7 @@ Public Class ProxyTests
             Assert.True(Service.HasEvent("Login_Limited"))
             ' Two link tries with MaxTries 1 block the address.
             Assert.Contains(Module_Interface.Block_Get_Temp(), Function(Item) Item.IP.Equals(IPAddress.Loopback))
+            Assert.Null(Service.Connect().Welcome)
         End Using
     End Sub
 

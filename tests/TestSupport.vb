@@ -33,6 +33,21 @@ Public Module TestSupport
         Return True
     End Function
 
+    ''' <summary>
+    ''' Debian's python3 with Arguments, once it listens on Port; its output is read and dropped.
+    ''' </summary>
+    Public Function StartPython(ByVal Arguments As String, ByVal Port As Integer) As Process
+        Dim Start As New ProcessStartInfo("/usr/bin/python3", Arguments)
+        Start.UseShellExecute = False
+        Start.RedirectStandardError = True
+        Start.RedirectStandardOutput = True
+        Dim Server As Process = Process.Start(Start)
+        Server.BeginErrorReadLine()
+        Server.BeginOutputReadLine()
+        Assert.True(WaitFor(Function() CanConnect(Port)), "python3 " & Arguments & " did not listen")
+        Return Server
+    End Function
+
     Public Function CanConnect(ByVal Port As Integer) As Boolean
         Try
             Using Client As New TcpClient("127.0.0.1", Port)
@@ -56,14 +71,7 @@ Public NotInheritable Class TargetServer
     Private ReadOnly Server As Process
 
     Public Sub New()
-        Dim Start As New ProcessStartInfo("/usr/bin/python3", String.Format("-m pyftpdlib -i 127.0.0.1 -p {0} -d {1} -u {2} -P {3} -w", Port, Root, User, Password))
-        Start.UseShellExecute = False
-        Start.RedirectStandardError = True
-        Start.RedirectStandardOutput = True
-        Server = Process.Start(Start)
-        Server.BeginErrorReadLine()
-        Server.BeginOutputReadLine()
-        Assert.True(WaitFor(Function() CanConnect(Port)), "the target FTP server did not start")
+        Server = StartPython(String.Format("-m pyftpdlib -i 127.0.0.1 -p {0} -d {1} -u {2} -P {3} -w", Port, Root, User, Password), Port)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -242,14 +250,7 @@ Public NotInheritable Class SqlServerStandIn
 
     Public Sub New()
         Dim Root As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(SqlServerStandIn).Assembly.Location), "..", "..", "..", ".."))
-        Dim Start As New ProcessStartInfo("/usr/bin/python3", String.Format("{0} {1} {2} {3}", Path.Combine(Root, "stubs", "tds_sqlite.py"), Port, Path.Combine(NewFolder(), "FTPShadowDatabase.sqlite"), Path.Combine(Root, "003_MainService", "src", "FTPShadowDatabase.sql")))
-        Start.UseShellExecute = False
-        Start.RedirectStandardOutput = True
-        Start.RedirectStandardError = True
-        Server = Process.Start(Start)
-        Server.BeginOutputReadLine()
-        Server.BeginErrorReadLine()
-        Assert.True(WaitFor(Function() CanConnect(Port)), "the SQL Server stand-in did not start")
+        Server = StartPython(String.Format("{0} {1} {2} {3}", Path.Combine(Root, "stubs", "tds_sqlite.py"), Port, Path.Combine(NewFolder(), "FTPShadowDatabase.sqlite"), Path.Combine(Root, "003_MainService", "src", "FTPShadowDatabase.sql")), Port)
     End Sub
 
     Public ReadOnly Property ConnectionString As String

@@ -573,6 +573,8 @@ Friend NotInheritable Class FtpSession
                     Else
 
                         Verb = Trim(Left(LowerCmd, 4))
+                        ' CDUP is mapped as CWD .., so it cannot leave the home path either.
+                        If Verb = "cdup" Then CmdLine = "CWD .." : Verb = "cwd"
 
                         If Verb = "cwd" Then
                             PendingDir = Mid(CmdLine, 5)
