@@ -17,10 +17,7 @@ Public Class BlockingTests
             Service.AddUser("alice", "pw")
             For Try_ As Integer = 1 To 2
                 Assert.False(IsRefused(Service))
-                Using Client As FtpClient = Service.Connect()
-                    Client.Send("USER alice")
-                    Assert.StartsWith("530", Client.Send("PASS wrong"))
-                End Using
+                Assert.StartsWith("530", Service.WrongPassword("alice"))
             Next
             Assert.True(IsRefused(Service))
             Dim Blocked As ManagementInterface.StructureModule.ListOfTempBlock = Module_Interface.Block_Get_Temp()
@@ -36,10 +33,7 @@ Public Class BlockingTests
         Using Service As New ProxyService
             Service.AddUser("alice", "pw")
             For Try_ As Integer = 1 To 3
-                Using Client As FtpClient = Service.Connect()
-                    Client.Send("USER alice")
-                    Assert.StartsWith("530", Client.Send("PASS wrong"))
-                End Using
+                Assert.StartsWith("530", Service.WrongPassword("alice"))
             Next
             Assert.False(IsRefused(Service))
             Assert.Empty(Module_Interface.Block_Get_Temp())

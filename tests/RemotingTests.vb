@@ -105,10 +105,7 @@ Public Class RemotingTests
             Assert.Equal({4, 50, 500, 1, 100, 1000}, Values)
             Service.AddUser("alice", "pw")
             For Try_ As Integer = 1 To 2
-                Using Client As FtpClient = Service.Connect()
-                    Client.Send("USER alice")
-                    Client.Send("PASS wrong")
-                End Using
+                Service.WrongPassword("alice")
             Next
             Dim Blocked As ManagementInterface.StructureModule.TempBlockItemStructure = Assert.Single(Remote.Block_Get_Temp())
             Assert.Equal(IPAddress.Loopback, Blocked.IP)

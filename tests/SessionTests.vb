@@ -11,10 +11,7 @@ Public Class SessionTests
             Using Client As FtpClient = Service.Login("alice", "pw")
                 Client.Send("QUIT")
             End Using
-            Using Client As FtpClient = Service.Connect()
-                Client.Send("USER alice")
-                Client.Send("PASS wrong")
-            End Using
+            Service.WrongPassword("alice")
             For Each Prefix As String In {"Connect: FTP Command Port: 127.0.0.1:", "Login: UserID:alice", "RemoteLogin: Target server login OK.", "Disconnect: User Quit", "Login_Failed: UserID:alice; WrongPassword"}
                 Assert.True(Service.HasEvent(Prefix), Prefix)
             Next

@@ -35,10 +35,7 @@ Public Class SqlStoreTests
             Using Client As FtpClient = Service.Login("bob", "pw")
                 Assert.StartsWith("257 ""/""", Client.Send("PWD"))
             End Using
-            Using Client As FtpClient = Service.Connect()
-                Client.Send("USER bob")
-                Assert.StartsWith("530", Client.Send("PASS wrong"))
-            End Using
+            Assert.StartsWith("530", Service.WrongPassword("bob"))
             Using Client As FtpClient = Service.Connect()
                 Assert.StartsWith("530", Client.Send("USER off"))
             End Using

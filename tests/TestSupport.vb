@@ -127,6 +127,16 @@ Public NotInheritable Class ProxyService
         Return Client
     End Function
 
+    ''' <summary>
+    ''' Logs in as Name with a wrong password and returns the proxy's reply.
+    ''' </summary>
+    Public Function WrongPassword(ByVal Name As String) As String
+        Using Client As FtpClient = Connect()
+            Client.Send("USER " & Name)
+            Return Client.Send("PASS wrong")
+        End Using
+    End Function
+
     Private Sub OnLogRaised(ByVal Time As Date, ByVal EventClass As Module_Event.EventClassEnum, ByVal Data As String, ByVal LinkID As Guid)
         SyncLock Events
             Events.Add(EventClass.ToString & ": " & Data)

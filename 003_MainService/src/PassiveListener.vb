@@ -43,10 +43,7 @@ Friend NotInheritable Class PassiveListener
     End Function
 
     Public Sub [Stop]()
-        SyncLock Me
-            Finished = True
-        End SyncLock
-        CloseAll()
+        Finish()
     End Sub
 
     Private Sub AcceptTask()
@@ -81,7 +78,7 @@ Friend NotInheritable Class PassiveListener
     End Sub
 
     ''' <summary>
-    ''' Closes everything; True only for the first call after the link was carried, never after Stop.
+    ''' Closes everything; True only for the first call, so no event follows Stop or another ending.
     ''' </summary>
     Private Function Finish() As Boolean
         SyncLock Me
