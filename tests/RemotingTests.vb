@@ -57,6 +57,22 @@ Public Class RemotingTests
     End Sub
 
     <Fact>
+    Public Sub AuthDataHoldsOnlyForTheClientThatGaveIt()
+        Using Service As New ProxyService
+            Dim Remote As ManagementInterface.ManagementInterface = Manager()
+            ' Another client: a thread that does not carry this one's call context.
+            Dim OtherRead As DataSet = New DataSet, Other As Threading.Thread
+            Using Threading.ExecutionContext.SuppressFlow()
+                Other = New Threading.Thread(Sub() OtherRead = Remote.DB_Read())
+                Other.Start()
+            End Using
+            Other.Join()
+            Assert.Null(OtherRead)
+            Assert.NotNull(Remote.DB_Read())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ManagerCannotConnectWithoutTheService()
         Dim Remote As ManagementInterface.ManagementInterface = Activator.GetObject(GetType(ManagementInterface.ManagementInterface), "tcp://localhost:" & FreePort() & "/FTPShadow2")
         Assert.ThrowsAny(Of Exception)(Function() Remote.AuthData("AuthKey"))

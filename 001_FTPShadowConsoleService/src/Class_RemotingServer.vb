@@ -2,12 +2,21 @@ Imports System.Net
 Imports ManagementInterface
 Imports System.IO
 Imports MainService
+Imports System.Runtime.Remoting.Messaging
 
 Public Class Class_RemotingServer
     Inherits MarshalByRefObject
     Implements ManagementInterface.ManagementInterface
 
-    Private Authed As Boolean
+    ''' <summary>
+    ''' The object is one for all clients, so the key a client gave to AuthData travels in that
+    ''' client's call context (it flows back to the caller and then rides on each of its calls).
+    ''' </summary>
+    Private ReadOnly Property Authed As Boolean
+        Get
+            Return My.Settings.AuthData.Equals(CallContext.LogicalGetData("AuthData"))
+        End Get
+    End Property
 
     Public Function DB_Delete(ByVal UserName As String) As Boolean Implements ManagementInterface.ManagementInterface.DB_Delete
         If Not Authed Then Return False
@@ -70,7 +79,7 @@ Public Class Class_RemotingServer
     End Sub
 
     Public Function AuthData(ByVal Data As String) As Boolean Implements ManagementInterface.ManagementInterface.AuthData
-        Authed = Data.Equals(My.Settings.AuthData)
+        CallContext.LogicalSetData("AuthData", Data)
         Return Authed
     End Function
 
