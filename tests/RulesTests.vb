@@ -16,6 +16,9 @@ Public Class RulesTests
         Assert.Equal("/home", PathUtils.ResolveWildcardPath("/", "/home", "/home/sub"))
         Assert.Equal("*", PathUtils.ResolveWildcardPath("../..", "/home", "/home/sub"))
         Assert.Equal("*", PathUtils.ResolveWildcardPath("/../other", "/home", "/home"))
+        ' A sibling whose name begins with the home folder's name is outside it.
+        Assert.Equal("*", PathUtils.ResolveWildcardPath("../home2/x", "/home", "/home"))
+        Assert.Equal("/x", PathUtils.ResolveWildcardPath("/x", "/", "/"))
         Assert.Equal("/sub", PathUtils.GetPathSuffix("/home/sub", 5))
         Assert.Equal("/", PathUtils.GetPathSuffix("/home", 5))
         Assert.Equal("*", PathUtils.GetPathSuffix("/", 5))

@@ -94,8 +94,9 @@ Module PathUtils
         Else
             Path = NormalizePath(subFolderOfUserRoot & "/" & mStringInput)
         End If
-        ' A "*" from NormalizePath also fails this prefix test and stays "*".
-        If Left(Path, UserRoot.Length) <> UserRoot Then Path = "*"
+        ' A "*" from NormalizePath also fails this prefix test and stays "*". The prefix must end
+        ' at a "/", so "/home2" is not under "/home".
+        If Left(Path, UserRoot.Length) <> UserRoot OrElse (Right(UserRoot, 1) <> "/" AndAlso Mid(Path & "/", UserRoot.Length + 1, 1) <> "/") Then Path = "*"
         Return PathResultTail & Path
     End Function
 
