@@ -77,10 +77,11 @@ Public Class ProxyTests
                 Assert.Equal("stored", File.ReadAllText(Path.Combine(Home, "stored.txt")))
                 Assert.Contains("stored.txt", Encoding.ASCII.GetString(Client.Transfer("LIST /", False, Replies)))
                 Assert.StartsWith("250", Client.Send("DELE /stored.txt"))
+                Assert.StartsWith("200", Client.Send("SITE CHMOD 644 /inside.txt"))
                 Assert.False(File.Exists(Path.Combine(Home, "stored.txt")))
             End Using
             ' A path above the home path ends the session instead of leaving the home path.
-            For Each Command As String In {"CWD ..", "CDUP", "RETR ../outside.txt", "LIST /.."}
+            For Each Command As String In {"CWD ..", "CDUP", "RETR ../outside.txt", "LIST /..", "XCWD ..", "XCUP", "MLSD /..", "SIZE ../outside.txt", "SITE CHMOD 644 ../outside.txt"}
                 Using Client As FtpClient = Service.Login("alice", "pw")
                     Assert.Null(Client.Send(Command))
                 End Using
@@ -129,9 +130,13 @@ Public Class ProxyTests
             File.WriteAllText(Path.Combine(Service.Target.Root, "known.txt"), "known contents")
             Service.AddUser("reader", "pw", IsReadOnly:=True)
             Using Client As FtpClient = Service.Login("reader", "pw")
-                For Each Command As String In {"STOR a.txt", "APPE a.txt", "DELE known.txt", "RNFR known.txt", "RNTO b.txt", "MKD d", "RMD d"}
+                For Each Command As String In {"STOR a.txt", "APPE a.txt", "DELE known.txt", "RNFR known.txt", "RNTO b.txt", "MKD d", "RMD d", "XMKD d", "XRMD d", "SITE CHMOD 600 known.txt"}
                     Assert.Equal("550 Permission denied.", Client.Send(Command))
                 Next
+                ' Two commands in one write are each checked.
+                Dim Pipelined As String() = {Client.Send("NOOP" & vbCrLf & "DELE known.txt"), Client.ReadReply()}
+                Assert.Contains("550 Permission denied.", Pipelined)
+                Assert.True(File.Exists(Path.Combine(Service.Target.Root, "known.txt")))
                 Dim Replies As New List(Of String)
                 Assert.Equal("known contents", Encoding.ASCII.GetString(Client.Transfer("RETR known.txt", False, Replies)))
             End Using

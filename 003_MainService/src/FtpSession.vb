@@ -152,6 +152,7 @@ Friend NotInheritable Class FtpSession
         Dim PathBuff As Byte()
         Dim FileName As String
         Dim CmdBuff As Byte()
+        Dim ModeAndPath As String()
 
         Try
             RMT_IP = CType(m_Sck.RemoteEndPoint, IPEndPoint)
@@ -171,7 +172,7 @@ Friend NotInheritable Class FtpSession
                 End If
             Loop
 
-            RecvLen = m_Sck.Receive(ByteBuff, Math.Min(8192, m_Sck.Available), SocketFlags.None)
+            RecvLen = ReceiveCommand()
             LoginCmd = Encoding.Default.GetString(ByteBuff, 0, RecvLen - 2)
 
             If Left(LCase(LoginCmd), 4) <> "user" Then
@@ -207,7 +208,7 @@ Friend NotInheritable Class FtpSession
                     End If
                 Loop
 
-                RecvLen = m_Sck.Receive(ByteBuff, Math.Min(8192, m_Sck.Available), SocketFlags.None)
+                RecvLen = ReceiveCommand()
                 LoginCmd = Encoding.Default.GetString(ByteBuff, 0, RecvLen - 2)
 
                 If Left(LCase(LoginCmd), 4) <> "pass" Then
@@ -537,7 +538,7 @@ Friend NotInheritable Class FtpSession
                     ClientPollCount = 0
                     IsBusy = True
 
-                    RecvLen = m_Sck.Receive(ByteBuff, Math.Min(8192, m_Sck.Available), SocketFlags.None)
+                    RecvLen = ReceiveCommand()
                     CmdLine = Encoding.Default.GetString(ByteBuff, 0, RecvLen - 2)
                     LowerCmd = LCase(CmdLine)
 
@@ -573,8 +574,10 @@ Friend NotInheritable Class FtpSession
                     Else
 
                         Verb = Trim(Left(LowerCmd, 4))
-                        ' CDUP is mapped as CWD .., so it cannot leave the home path either.
-                        If Verb = "cdup" Then CmdLine = "CWD .." : Verb = "cwd"
+                        ' XCWD, XMKD and XRMD are mapped as CWD, MKD and RMD, and CDUP and XCUP as CWD .., so
+                        ' they cannot leave the home path either.
+                        If Verb = "xcwd" OrElse Verb = "xmkd" OrElse Verb = "xrmd" Then CmdLine = Mid(CmdLine, 2) : Verb = Mid(Verb, 2)
+                        If Verb = "cdup" OrElse Verb = "xcup" Then CmdLine = "CWD .." : Verb = "cwd"
 
                         If Verb = "cwd" Then
                             PendingDir = Mid(CmdLine, 5)
@@ -606,7 +609,7 @@ Friend NotInheritable Class FtpSession
 
                         End If
 
-                        If Verb = "cwd" OrElse Verb = "rmd" OrElse Verb = "mkd" OrElse (Verb = "list" AndAlso CmdLine.Length > 5) OrElse (Verb = "stat" AndAlso CmdLine.Length > 5) Then
+                        If Verb = "cwd" OrElse Verb = "rmd" OrElse Verb = "mkd" OrElse ((Verb = "list" OrElse Verb = "mlsd" OrElse Verb = "mlst") AndAlso CmdLine.Length > 5) OrElse (Verb = "stat" AndAlso CmdLine.Length > 5) Then
 
                             If IsReadOnly = True AndAlso (Verb = "rmd" OrElse Verb = "mkd") Then
                                 m_Sck.Send(Broadcaster.PermissionDenied, Broadcaster.PermissionDenied.Length, SocketFlags.None)
@@ -650,7 +653,31 @@ Friend NotInheritable Class FtpSession
 
                         End If
 
-                        If Verb = "retr" OrElse Verb = "appe" OrElse Verb = "dele" OrElse Verb = "stor" OrElse Verb = "stou" OrElse Verb = "rnfr" OrElse Verb = "rnto" OrElse Verb = "xcrc" Then
+                        If Verb = "site" AndAlso Left(LowerCmd, 11) = "site chmod " Then
+
+                            If IsReadOnly = True Then
+                                m_Sck.Send(Broadcaster.PermissionDenied, Broadcaster.PermissionDenied.Length, SocketFlags.None)
+                                GoTo NextLoop
+                            End If
+
+                            ' SITE CHMOD mode path
+                            ModeAndPath = Split(Trim(Mid(CmdLine, 12)) & " ", " ", 2)
+                            NewPath = PathUtils.ResolveWildcardPath(ModeAndPath(1), AccountFolder, CurrentDir)
+                            If NewPath = "*" Then
+                                ClosReason = "Directory converting error."
+                                _RestartHost()
+                                Exit Sub
+                            End If
+
+                            CmdLine = "SITE CHMOD " + ModeAndPath(0) + " " + NewPath + vbCrLf
+                            CmdBuff = Encoding.Default.GetBytes(CmdLine)
+                            RecvLen = CmdBuff.Length
+                            Array.Copy(CmdBuff, ByteBuff, RecvLen)
+                            CmdBuff = Nothing
+
+                        End If
+
+                        If Verb = "retr" OrElse Verb = "appe" OrElse Verb = "dele" OrElse Verb = "stor" OrElse Verb = "stou" OrElse Verb = "rnfr" OrElse Verb = "rnto" OrElse Verb = "xcrc" OrElse Verb = "size" OrElse Verb = "mdtm" Then
 
                             If IsReadOnly = True AndAlso (Verb = "dele" OrElse Verb = "stor" OrElse Verb = "stou" OrElse Verb = "rnfr" OrElse Verb = "rnto" OrElse Verb = "appe") Then
                                 m_Sck.Send(Broadcaster.PermissionDenied, Broadcaster.PermissionDenied.Length, SocketFlags.None)
@@ -701,6 +728,16 @@ NextLoop:
         End Try
 
     End Sub
+
+    ''' <summary>
+    ''' Receives the client's first waiting command line into ByteBuff and returns its length; the
+    ''' lines after it stay for the next call.
+    ''' </summary>
+    Private Function ReceiveCommand() As Integer
+        Dim Length As Integer = m_Sck.Receive(ByteBuff, Math.Min(8192, m_Sck.Available), SocketFlags.Peek)
+        Dim LineEnd As Integer = Array.IndexOf(ByteBuff, CByte(10), 0, Length)
+        Return m_Sck.Receive(ByteBuff, If(LineEnd < 0, Length, LineEnd + 1), SocketFlags.None)
+    End Function
 
     Private Sub objRD_Closed() Handles objRD.Closed
         objRD = Nothing
