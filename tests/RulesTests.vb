@@ -35,6 +35,7 @@ Public Class RulesTests
         Dim Listener As New IPEndPoint(IPAddress.Any, 1025)
         Assert.Equal("198,51,100,9,4,1", IpEndPointHelper.FormatEndPoint(Listener, "", Control))
         Assert.Equal("192,0,2,7,4,1", IpEndPointHelper.FormatEndPoint(Listener, "192.0.2.7", Control))
+        Assert.Equal("198,51,100,9,4,1", IpEndPointHelper.FormatEndPoint(Listener, "", New IPEndPoint(IPAddress.Parse("::ffff:198.51.100.9"), 21)))
     End Sub
 
     <Fact>

@@ -25,9 +25,9 @@ Friend Module IpEndPointHelper
     Public Function FormatEndPoint(Ip As System.Net.IPEndPoint, thestring As String, ByVal ePIP As System.Net.IPEndPoint) As String
         Dim tempstring() As String
         If thestring = "" Then
-            tempstring = ePIP.Address.ToString.Split("."c)
+            tempstring = ePIP.Address.MapToIPv4.ToString.Split("."c)
         Else
-            tempstring = ResolveAddress(thestring).ToString.Split("."c)
+            tempstring = ResolveAddress(thestring).MapToIPv4.ToString.Split("."c)
         End If
         Dim portNumber As Integer = Ip.Port
         Dim portnumberSTorD As Integer
@@ -51,7 +51,7 @@ Friend Module IpEndPointHelper
     ''' <summary>
     ''' checks if string is ip address
     ''' if true it returns the ip address object, 
-    ''' if false it resolves hostname and returns ipaddress
+    ''' if false it resolves hostname and returns its first IPv4 address
     ''' </summary>
     Friend Function ResolveAddress(ByVal IP As String) As System.Net.IPAddress
         Dim address As Net.IPAddress
@@ -59,7 +59,7 @@ Friend Module IpEndPointHelper
         If result = True Then
             Return address
         Else
-            Return Net.Dns.GetHostAddresses(IP)(0)
+            Return Array.Find(Net.Dns.GetHostAddresses(IP), Function(Found) Found.AddressFamily = AddressFamily.InterNetwork)
         End If
     End Function
 End Module

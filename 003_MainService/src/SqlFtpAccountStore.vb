@@ -86,9 +86,9 @@ Friend NotInheritable Class SqlFtpAccountStore
             Dim host As String = reader(0).ToString
             Dim port As Integer = CInt(reader(1))
 
-            ' Only the first resolved address is used. A failed lookup or an empty result
+            ' Only the first resolved IPv4 address is used. A failed lookup or an empty result
             ' throws and the method returns False.
-            endPoint = New IPEndPoint(Dns.GetHostAddresses(host)(0), port)
+            endPoint = New IPEndPoint(IpEndPointHelper.ResolveAddress(host), port)
             accessId = reader(2).ToString
             accessPass = reader(3).ToString
             path = reader(4).ToString

@@ -197,7 +197,7 @@ Jumper:         Dim NewRow As DataRow = .NewRow
                 If searchRow Is Nothing Then Exit Try
                 If searchRow.Length <= 0 Then Exit Try
                 If Not CBool(searchRow(0).Item("Enabled").ToString) Then Exit Try
-                IPEndPoint = New Net.IPEndPoint(Net.Dns.GetHostAddresses(searchRow(0).Item("IP").ToString)(0), CInt(searchRow(0).Item("Port").ToString))
+                IPEndPoint = New Net.IPEndPoint(IpEndPointHelper.ResolveAddress(searchRow(0).Item("IP").ToString), CInt(searchRow(0).Item("Port").ToString))
                 AccessID = searchRow(0).Item("AccessID").ToString
                 AccessPass = searchRow(0).Item("AccessPass").ToString
                 Path = searchRow(0).Item("Path").ToString
