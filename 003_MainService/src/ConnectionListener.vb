@@ -66,19 +66,22 @@ Friend NotInheritable Class ConnectionListener
             'close all clients
             Dim Key() As Guid
             ' Exit Sub inside Try still runs Finally, so _clients is Nothing after every path.
-            If _clients.Count = 0 Then Exit Sub
-            ' Sessions are given _clients, so the keys are copied before stopping them.
-            ReDim Key(0 To _clients.Keys.Count - 1)
-            _clients.Keys.CopyTo(Key, 0)
+            ' Sessions remove themselves from _clients under SyncLock, on their own threads.
+            SyncLock _clients
+                If _clients.Count = 0 Then Exit Sub
+                ' Sessions are given _clients, so the keys are copied before stopping them.
+                ReDim Key(0 To _clients.Keys.Count - 1)
+                _clients.Keys.CopyTo(Key, 0)
 
-            Dim I As Integer
-            Dim LinkID As Guid
-            For I = 0 To Key.Length - 1
-                LinkID = Key(I)
-                If _clients.ContainsKey(LinkID) Then
-                    _clients.Item(LinkID).Stop()
-                End If
-            Next
+                Dim I As Integer
+                Dim LinkID As Guid
+                For I = 0 To Key.Length - 1
+                    LinkID = Key(I)
+                    If _clients.ContainsKey(LinkID) Then
+                        _clients.Item(LinkID).Stop()
+                    End If
+                Next
+            End SyncLock
             Key = Nothing
         Catch ex As Exception
             Exit Sub
@@ -88,8 +91,10 @@ Friend NotInheritable Class ConnectionListener
     End Sub
 
     Public Function KillClient(ByVal LinkID As Guid) As Boolean
-        If _clients.ContainsKey(LinkID) = False Then Return False
-        _clients.Item(LinkID).Stop()
+        SyncLock _clients
+            If _clients.ContainsKey(LinkID) = False Then Return False
+            _clients.Item(LinkID).Stop()
+        End SyncLock
         Return True
     End Function
 
@@ -123,7 +128,9 @@ Friend NotInheritable Class ConnectionListener
 
                 Network = New FtpSession(_clients, Socket, LinkID)
                 ' The session is in _clients before Start runs.
-                _clients.Add(LinkID, Network)
+                SyncLock _clients
+                    _clients.Add(LinkID, Network)
+                End SyncLock
                 Network.Start()
             Catch ex As Exception
                 ' An error on one connection is dropped and listening goes on.

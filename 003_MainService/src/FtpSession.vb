@@ -72,9 +72,11 @@ Friend NotInheritable Class FtpSession
 
         Try
 
-            If m_Pool.ContainsKey(m_LinkID) Then
-                m_Pool.Remove(m_LinkID)
-            End If
+            SyncLock m_Pool
+                If m_Pool.ContainsKey(m_LinkID) Then
+                    m_Pool.Remove(m_LinkID)
+                End If
+            End SyncLock
 
             Try
                 SessionThread.Abort()

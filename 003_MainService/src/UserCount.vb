@@ -3,6 +3,7 @@ Imports System.Threading
 
 ''' <summary>
 ''' Tracks sessions by ID, and for each user name counts its sessions in total and for each address.
+''' Sessions, the maintenance thread and the online list use it at once, so each takes SyncLock Users.
 ''' </summary>
 Public NotInheritable Class UserCount
     Public Users As New Dictionary(Of Guid, UserInfoStructure)
@@ -19,27 +20,31 @@ Public NotInheritable Class UserCount
         ' Maintanance loops without end, so this abort is what stops it.
         MaintananceThread.Abort()
         MaintananceThread = Nothing
-        Users.Clear()
-        UserNameCount.Clear()
+        SyncLock Users
+            Users.Clear()
+            UserNameCount.Clear()
+        End SyncLock
     End Sub
 
     Private Sub Maintanance()
         Do
             If MaintananceQueue.Count <> 0 Then
                 Try
-                    Dim FirstID As Guid = MaintananceQueue.Dequeue
-                    If Users.ContainsKey(FirstID) Then
-                        Dim InfoToRemove As UserInfoStructure = Users(FirstID)
-                        If UserNameCount.ContainsKey(InfoToRemove.Name) Then
-                            If UserNameCount(InfoToRemove.Name).Count > 1 Then
-                                UserNameCount(InfoToRemove.Name).Count -= 1
-                                UserNameCount(InfoToRemove.Name).CountPerIP_Minus(InfoToRemove.IP)
-                            Else
-                                UserNameCount.Remove(InfoToRemove.Name)
+                    SyncLock Users
+                        Dim FirstID As Guid = MaintananceQueue.Dequeue
+                        If Users.ContainsKey(FirstID) Then
+                            Dim InfoToRemove As UserInfoStructure = Users(FirstID)
+                            If UserNameCount.ContainsKey(InfoToRemove.Name) Then
+                                If UserNameCount(InfoToRemove.Name).Count > 1 Then
+                                    UserNameCount(InfoToRemove.Name).Count -= 1
+                                    UserNameCount(InfoToRemove.Name).CountPerIP_Minus(InfoToRemove.IP)
+                                Else
+                                    UserNameCount.Remove(InfoToRemove.Name)
+                                End If
                             End If
+                            Users.Remove(FirstID)
                         End If
-                        Users.Remove(FirstID)
-                    End If
+                    End SyncLock
                 Catch ex As Exception
                 End Try
             Else
@@ -54,53 +59,63 @@ Public NotInheritable Class UserCount
             .IP = IP,
             .Name = UserName
         }
-        Users.Add(ID, NewInfoStructure)
-        ' A new CountClass starts with Count 1, so the first session needs no increment.
-        If UserNameCount.ContainsKey(UserName) Then UserNameCount(UserName).Count += 1 Else UserNameCount.Add(UserName, New CountClass)
-        ' A new address entry starts at 1 hit. For example, two sessions for one name from one
-        ' address give Count 2 and Hits 2.
-        UserNameCount(UserName).CountPerIP_Plus(IP)
+        SyncLock Users
+            Users.Add(ID, NewInfoStructure)
+            ' A new CountClass starts with Count 1, so the first session needs no increment.
+            If UserNameCount.ContainsKey(UserName) Then UserNameCount(UserName).Count += 1 Else UserNameCount.Add(UserName, New CountClass)
+            ' A new address entry starts at 1 hit. For example, two sessions for one name from one
+            ' address give Count 2 and Hits 2.
+            UserNameCount(UserName).CountPerIP_Plus(IP)
+        End SyncLock
     End Sub
 
     Public Sub RemoveUser(ByVal ID As Guid)
         ' Queued for the maintenance thread, which repeats this removal only while the ID is still
         ' in Users.
-        MaintananceQueue.Enqueue(ID)
-        If Users.ContainsKey(ID) Then
-            Dim InfoToRemove As UserInfoStructure = Users(ID)
-            If UserNameCount.ContainsKey(InfoToRemove.Name) Then
-                ' At Count 1 the whole entry goes, including its per-address counts, so no
-                ' per-address decrement is needed.
-                If UserNameCount(InfoToRemove.Name).Count > 1 Then
-                    UserNameCount(InfoToRemove.Name).Count -= 1
-                    UserNameCount(InfoToRemove.Name).CountPerIP_Minus(InfoToRemove.IP)
-                Else
-                    UserNameCount.Remove(InfoToRemove.Name)
+        SyncLock Users
+            MaintananceQueue.Enqueue(ID)
+            If Users.ContainsKey(ID) Then
+                Dim InfoToRemove As UserInfoStructure = Users(ID)
+                If UserNameCount.ContainsKey(InfoToRemove.Name) Then
+                    ' At Count 1 the whole entry goes, including its per-address counts, so no
+                    ' per-address decrement is needed.
+                    If UserNameCount(InfoToRemove.Name).Count > 1 Then
+                        UserNameCount(InfoToRemove.Name).Count -= 1
+                        UserNameCount(InfoToRemove.Name).CountPerIP_Minus(InfoToRemove.IP)
+                    Else
+                        UserNameCount.Remove(InfoToRemove.Name)
+                    End If
                 End If
+                Users.Remove(ID)
             End If
-            Users.Remove(ID)
-        End If
+        End SyncLock
     End Sub
 
     Public Function GetCount(ByVal UserName As String) As Integer
-        If UserNameCount.ContainsKey(UserName) Then
-            Return UserNameCount(UserName).Count
-        Else
-            Return 0
-        End If
+        SyncLock Users
+            If UserNameCount.ContainsKey(UserName) Then
+                Return UserNameCount(UserName).Count
+            Else
+                Return 0
+            End If
+        End SyncLock
     End Function
 
     Public Function GetCountPerIP(ByVal UserName As String, ByVal IP As IPAddress) As Integer
-        If UserNameCount.ContainsKey(UserName) Then
-            Return UserNameCount(UserName).CountPerIP_Get(IP)
-        Else
-            Return 0
-        End If
+        SyncLock Users
+            If UserNameCount.ContainsKey(UserName) Then
+                Return UserNameCount(UserName).CountPerIP_Get(IP)
+            Else
+                Return 0
+            End If
+        End SyncLock
     End Function
 
     Public Function GetInfo(ByVal ID As Guid) As UserInfoStructure
         ' For this structure, Nothing yields default values: both IP and Name are Nothing.
-        If Users.ContainsKey(ID) Then Return Users(ID) Else Return Nothing
+        SyncLock Users
+            If Users.ContainsKey(ID) Then Return Users(ID) Else Return Nothing
+        End SyncLock
     End Function
 
     Public Structure UserInfoStructure
