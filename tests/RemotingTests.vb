@@ -88,6 +88,8 @@ Public Class RemotingTests
             Assert.Equal("bob", Row("UserID"))
             Assert.Equal(2, CInt(Row("MaxCount")))
             Assert.True(CBool(Row("NeedRedirection")))
+            ' A disabled account can be enabled again.
+            Assert.True(Remote.DB_Update("bob", "x", "127.0.0.1", 21, "a", "b", "/", "", False, False, 0, 0, False, IPAddress.Parse("0.0.0.0")))
             Assert.True(Remote.DB_Update("bob", "j+TBFFEoHAlKZXjm3b9e7Q==", "127.0.0.1", Service.Target.Port, "target", "secret", "/", "asp", True, True, 2, 1, True, IPAddress.Parse("0.0.0.0")))
             Row = Remote.DB_Read().Tables(0).Rows(0)
             Assert.True(CBool(Row("ReadOnly")))

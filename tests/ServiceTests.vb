@@ -17,4 +17,16 @@ Public Class ServiceTests
         Assert.False(Module_Interface.Service_Status)
         Assert.False(CanConnect(Port))
     End Sub
+
+    <Fact>
+    Public Sub SettingsFileThatDoesNotReadStopsTheStartAndIsKept()
+        SettingExchange.DBMode = SettingExchange.DB_Mode.XML
+        SettingExchange.DBString = IO.Path.Combine(NewFolder(), "Settings.xml")
+        SettingExchange.ServicePort = FreePort()
+        IO.File.WriteAllText(SettingExchange.DBString, "not a data set")
+        Dim Started As Boolean = Module_Interface.Service_Start()
+        Module_Interface.Service_Stop()
+        Assert.False(Started)
+        Assert.Equal("not a data set", IO.File.ReadAllText(SettingExchange.DBString))
+    End Sub
 End Class

@@ -14,6 +14,7 @@ Friend NotInheritable Class XmlAccountStore
             End If
         Catch ex As Exception
             DBString = "C:\FTPShadow\Settings.xml"
+            file = DBString
             RaiseNeedSave()
         End Try
         Try
@@ -49,6 +50,8 @@ Friend NotInheritable Class XmlAccountStore
                 accountData.Tables.Add(MissingBlock)
             End If
         Catch ex As Exception
+            ' Only a missing file is made anew; one that does not read stops the store instead.
+            If My.Computer.FileSystem.FileExists(file) Then Throw
             accountData = New DataSet(DataSetName)
             Dim PreTable As New DataTable("FTP")
             With PreTable
@@ -235,7 +238,6 @@ Jumper:         Dim NewRow As DataRow = .NewRow
                 Dim searchRow() As DataRow = .Select("UserID='" & EscapeQuotes(UserName) & "'")
                 If searchRow Is Nothing Then Exit Try
                 If searchRow.Length <= 0 Then Exit Try
-                If Not CBool(searchRow(0).Item("Enabled").ToString) Then Exit Try
                 searchRow(0).Item("UserID") = UserName
                 searchRow(0).Item("PasswordHashed") = PasswordHashed
                 searchRow(0).Item("IP") = Domain
