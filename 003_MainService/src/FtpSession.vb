@@ -483,6 +483,10 @@ Friend NotInheritable Class FtpSession
                             StartPos = PasvReply.IndexOf("(") + 1
                             EndPos = PasvReply.IndexOf(")", StartPos)
 
+                            If objRD IsNot Nothing Then
+                                objRD.Stop()
+                            End If
+
                             objRD = New PassiveListener
                             PasvEP = objRD.Start()
 

@@ -70,8 +70,12 @@ Friend Module ServiceHost
                 'not the time to reset
                 LoopMinutes = 0
             Else
-                ServerOptions.Load()
-                Broadcaster.SendWelcome(SettingExchange.Welcome)
+                ' A reload that fails must not end the whole process.
+                Try
+                    ServerOptions.Load()
+                    Broadcaster.SendWelcome(SettingExchange.Welcome)
+                Catch ex As Exception
+                End Try
                 LoopMinutes = 0
             End If
 
