@@ -327,13 +327,13 @@ Partial Public Class MainForm
                         FTPShadowDataRow("Block_TryPassword_MaxTries").ToString, _
                         FTPShadowDataRow("Block_TryPassword_MinTime").ToString, _
                         FTPShadowDataRow("Block_TryPassword_BlockTime").ToString)
+                    MsgBox("done.")
 
                 Catch ex As Exception
                     MsgBox("Cannot import settings.")
                 End Try
                 Link_BlockGetSettings_LinkClicked(sender, e)
                 Link_SettingGetSetting_LinkClicked(sender, e)
-                MsgBox("done.")
             End If
         End With
     End Sub
