@@ -77,8 +77,8 @@ Public Class ProxyTests
                 Assert.Equal("stored", File.ReadAllText(Path.Combine(Home, "stored.txt")))
                 Assert.Contains("stored.txt", Encoding.ASCII.GetString(Client.Transfer("LIST /", False, Replies)))
                 Assert.StartsWith("250", Client.Send("DELE /stored.txt"))
-                Assert.StartsWith("200", Client.Send("SITE CHMOD 644 /inside.txt"))
                 Assert.False(File.Exists(Path.Combine(Home, "stored.txt")))
+                Assert.StartsWith("200", Client.Send("SITE CHMOD 644 /inside.txt"))
             End Using
             ' A path above the home path ends the session instead of leaving the home path.
             For Each Command As String In {"CWD ..", "CDUP", "RETR ../outside.txt", "LIST /..", "XCWD ..", "XCUP", "MLSD /..", "SIZE ../outside.txt", "SITE CHMOD 644 ../outside.txt"}

@@ -705,10 +705,6 @@ Friend NotInheritable Class FtpSession
 
                         End If
 
-                        If Verb = "cdup" Then
-                            PendingDir = ".."
-                        End If
-
                         m_RMT_Sck.Send(ByteBuff, RecvLen, SocketFlags.None)
 
                     End If

@@ -3,7 +3,7 @@ Imports System.Threading
 
 ''' <summary>
 ''' Tracks sessions by ID, and for each user name counts its sessions in total and for each address.
-''' Sessions, the maintenance thread and the online list use it at once, so each takes SyncLock Users.
+''' Session threads and the maintenance thread change it at once, so each member here takes SyncLock Users.
 ''' </summary>
 Public NotInheritable Class UserCount
     Public Users As New Dictionary(Of Guid, UserInfoStructure)
