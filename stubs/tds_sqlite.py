@@ -2,7 +2,7 @@
 """Stand-in for SQL Server, for SqlFtpAccountStore (DBMode 1) where no SQL Server can be had.
 
 A TDS server on a loopback port that hands each statement to SQLite, on a database file created
-from the schema file (003_MainService/src/FTPShadowDatabase.sql). It speaks only what this
+from the schema file (MainService/FTPShadowDatabase.sql). It speaks only what this
 project's SqlClient calls need: PRELOGIN (encryption not supported, so the login comes in clear),
 LOGIN7 (accepted), SQL batches, RPC sp_executesql with string parameters, result sets with their
 column types (nvarchar, int, bit, taken from the schema) and rows, row counts, and an error reply

@@ -260,7 +260,7 @@ Public NotInheritable Class SqlServerStandIn
 
     Public Sub New()
         Dim Root As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(SqlServerStandIn).Assembly.Location), "..", "..", "..", ".."))
-        Server = StartPython(String.Format("{0} {1} {2} {3}", Path.Combine(Root, "stubs", "tds_sqlite.py"), Port, Path.Combine(NewFolder(), "FTPShadowDatabase.sqlite"), Path.Combine(Root, "003_MainService", "src", "FTPShadowDatabase.sql")), Port)
+        Server = StartPython(String.Format("{0} {1} {2} {3}", Path.Combine(Root, "stubs", "tds_sqlite.py"), Port, Path.Combine(NewFolder(), "FTPShadowDatabase.sqlite"), Path.Combine(Root, "MainService", "FTPShadowDatabase.sql")), Port)
     End Sub
 
     Public ReadOnly Property ConnectionString As String

@@ -13,7 +13,7 @@ Public Class WindowsServiceTests
     ''' </summary>
     Private Shared Function PrepareHost(ByVal Folder As String, ByVal Settings As Dictionary(Of String, String), ByVal RemotingPort As Integer) As String
         Dim Built As String = Path.GetDirectoryName(GetType(WindowsServiceTests).Assembly.Location)
-        Built = Path.GetFullPath(Path.Combine(Built, "..", "..", "..", "..", "002_FTPShadowWindowsService", "src", "bin", "Debug", "net48"))
+        Built = Path.GetFullPath(Path.Combine(Built, "..", "..", "..", "..", "FTPShadowWindowsService", "bin", "Debug", "net48"))
         For Each BuiltFile As String In Directory.GetFiles(Built)
             File.Copy(BuiltFile, Path.Combine(Folder, Path.GetFileName(BuiltFile)))
         Next
