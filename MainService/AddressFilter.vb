@@ -5,17 +5,17 @@ Imports System.Timers
 Friend Module AddressFilter
 
     Public Sub Initialize()
-        IpWhitelist.AllowedIps = New Global.System.Collections.Generic.List(Of System.Net.IPAddress)()
+        PermanentBlockList.BlockedIps = New Global.System.Collections.Generic.List(Of System.Net.IPAddress)()
         IpBlocker.PasswordBlockedUntil = New Global.System.Collections.Generic.Dictionary(Of System.Net.IPAddress, Date)()
         IpBlocker.LinkBlockedUntil = New System.Collections.Generic.Dictionary(Of System.Net.IPAddress, Date)()
-        IpWhitelist.Reload()
+        PermanentBlockList.Reload()
         IpBlocker.PasswordAttempts = New Global.System.Collections.Generic.Dictionary(Of Net.IPAddress, Generic.Queue(Of Date))()
         IpBlocker.LinkAttempts = New System.Collections.Generic.Dictionary(Of System.Net.IPAddress, System.Collections.Generic.Queue(Of System.DateTime))()
     End Sub
 
     Public Sub Shutdown()
-        IpWhitelist.AllowedIps.Clear()
-        IpWhitelist.AllowedIps = Nothing
+        PermanentBlockList.BlockedIps.Clear()
+        PermanentBlockList.BlockedIps = Nothing
         IpBlocker.PasswordBlockedUntil.Clear()
         IpBlocker.PasswordBlockedUntil = Nothing
         IpBlocker.LinkBlockedUntil.Clear()
@@ -27,7 +27,7 @@ Friend Module AddressFilter
     End Sub
 
     Public Function IsRestricted(ByVal IP As Net.IPAddress) As Boolean
-        If Not IpWhitelist.IsAllowed(IP) AndAlso Not IpBlocker.IsBlocked(IP) = True Then
+        If Not PermanentBlockList.IsBlocked(IP) AndAlso Not IpBlocker.IsBlocked(IP) = True Then
             Return False
         Else
             Return True

@@ -277,10 +277,10 @@ Friend NotInheritable Class SqlFtpAccountStore
         End With
         Try
             connection.Open()
-            ' Reload runs only when a row was removed, keeping IpWhitelist in step with the
+            ' Reload runs only when a row was removed, keeping PermanentBlockList in step with the
             ' table without reloading for no change.
             If command.ExecuteNonQuery > 0 Then
-                IpWhitelist.Reload()
+                PermanentBlockList.Reload()
                 Return True
             End If
             Return False
@@ -304,9 +304,9 @@ Friend NotInheritable Class SqlFtpAccountStore
             If command.ExecuteNonQuery <= 0 Then
                 Return False
             End If
-            ' Reload happens only after the row is stored, so IpWhitelist never picks up an
+            ' Reload happens only after the row is stored, so PermanentBlockList never picks up an
             ' address the table lacks.
-            IpWhitelist.Reload()
+            PermanentBlockList.Reload()
             Return True
         Catch ex As Exception
             Return False

@@ -95,7 +95,7 @@ Friend NotInheritable Class XmlAccountStore
                 .Rows.Remove(searchRow(0))
                 Write()
                 Return_ = True
-                IpWhitelist.Reload()
+                PermanentBlockList.Reload()
             End With
         Catch ex As Exception
         End Try
@@ -107,15 +107,15 @@ Friend NotInheritable Class XmlAccountStore
         Try
             With accountData.Tables("PermanenceBlock")
                 Dim searchRow() As DataRow = .Select("BlockedIP='" & IP.ToString & "'")
-                If searchRow Is Nothing Then GoTo Jumper
-                If searchRow.Length = 0 Then GoTo Jumper
+                If searchRow Is Nothing Then GoTo AddRow
+                If searchRow.Length = 0 Then GoTo AddRow
                 Exit Try
-Jumper:         Dim NewRow As DataRow = .NewRow
+AddRow:         Dim NewRow As DataRow = .NewRow
                 NewRow.Item(0) = IP.ToString
                 .Rows.Add(NewRow)
                 Write()
                 Return_ = True
-                IpWhitelist.Reload()
+                PermanentBlockList.Reload()
             End With
         Catch ex As Exception
         End Try
@@ -158,10 +158,10 @@ Jumper:         Dim NewRow As DataRow = .NewRow
         Try
             With accountData.Tables("FTP")
                 Dim searchRow() As DataRow = .Select("UserID='" & EscapeQuotes(UserName) & "'")
-                If searchRow Is Nothing Then GoTo Jumper
-                If searchRow.Length = 0 Then GoTo Jumper
+                If searchRow Is Nothing Then GoTo AddRow
+                If searchRow.Length = 0 Then GoTo AddRow
                 Exit Try
-Jumper:         Dim NewRow As DataRow = .NewRow
+AddRow:         Dim NewRow As DataRow = .NewRow
                 NewRow.Item("UserID") = UserName
                 NewRow.Item("PasswordHashed") = PasswordHashed
                 NewRow.Item("IP") = Domain
