@@ -5,7 +5,7 @@ Imports System.Threading
 
 Friend NotInheritable Class FtpSession
 
-    Private WithEvents objRD As PassiveListener
+    Private WithEvents DataLink As PassiveListener
 
     Private m_LinkID As Guid
     Private m_Pool As Dictionary(Of Guid, FtpSession)
@@ -19,7 +19,7 @@ Friend NotInheritable Class FtpSession
     Private Password As String
     Private RMUserID As String
     Private RMPassword As String
-    Private RMIP As IPEndPoint
+    Private TargetEndPoint As IPEndPoint
     Private AccountFolder As String
     Private CurrentDir As String
     Private LoginCmd As String
@@ -31,11 +31,11 @@ Friend NotInheritable Class FtpSession
     Private FileFilterList() As String
     Private MaxCount As Integer
     Private MaxCountPerIP As Integer
-    Private ClosReason As String = "Unknown"
+    Private CloseReason As String = "Unknown"
     Private Const FtpDvr As Integer = 1
     Private IsCloseLink As Boolean
     Private RMT_IsClose As Boolean
-    Private DisFL As Boolean = False
+    Private Disconnected As Boolean = False
     Private LoginOK As Boolean
     Private SysNotice As Byte()
     Private IsBusy As Boolean
@@ -54,16 +54,16 @@ Friend NotInheritable Class FtpSession
     End Sub
 
     Public Sub [Stop]()
-        ClosReason = "FTP Shadow Service Closing / User Kill"
+        CloseReason = "FTP Shadow Service Closing / User Kill"
         Disconnect()
     End Sub
 
     Public Sub Disconnect()
 
-        If DisFL = True Then Exit Sub
-        DisFL = True
+        If Disconnected = True Then Exit Sub
+        Disconnected = True
 
-        PublishEvent(EventClassEnum.Disconnect, ClosReason, m_LinkID)
+        PublishEvent(EventClassEnum.Disconnect, CloseReason, m_LinkID)
 
         If LoginOK = True Then
             LoginOK = False
@@ -120,9 +120,9 @@ Friend NotInheritable Class FtpSession
 
     End Sub
 
-    Private Sub _RestartHost()
+    Private Sub BeginDisconnect()
 
-        If DisFL = True Then
+        If Disconnected = True Then
             Exit Sub
         End If
         Dim RestThr As Thread
@@ -132,7 +132,7 @@ Friend NotInheritable Class FtpSession
 
     Private Sub _SessionCore()
 
-        Dim RMT_IP As IPEndPoint
+        Dim ClientEndPoint As IPEndPoint
         Dim Verb As String
         Dim CmdLine As String
         Dim LowerCmd As String
@@ -157,9 +157,9 @@ Friend NotInheritable Class FtpSession
         Dim ModeAndPath As String()
 
         Try
-            RMT_IP = CType(m_Sck.RemoteEndPoint, IPEndPoint)
+            ClientEndPoint = CType(m_Sck.RemoteEndPoint, IPEndPoint)
 
-            PublishEvent(EventClassEnum.Connect, "FTP Command Port: " + RMT_IP.ToString, m_LinkID)
+            PublishEvent(EventClassEnum.Connect, "FTP Command Port: " + ClientEndPoint.ToString, m_LinkID)
 
             m_Sck.Send(Broadcaster.Welcome, SocketFlags.None)
             LastSendTime = Now.AddSeconds(30)
@@ -168,8 +168,8 @@ Friend NotInheritable Class FtpSession
             Do While m_Sck.Available = 0
                 Thread.Sleep(200)
                 If LastSendTime < Now Then
-                    ClosReason = "Timeout"
-                    _RestartHost()
+                    CloseReason = "Timeout"
+                    BeginDisconnect()
                     Exit Sub
                 End If
             Loop
@@ -178,9 +178,9 @@ Friend NotInheritable Class FtpSession
             LoginCmd = Encoding.Default.GetString(ByteBuff, 0, RecvLen - 2)
 
             If Left(LCase(LoginCmd), 4) <> "user" Then
-                ClosReason = "Client Command Error."
+                CloseReason = "Client Command Error."
                 PublishEvent(EventClassEnum.Login_Failed, "Client Command Error.", m_LinkID)
-                _RestartHost()
+                BeginDisconnect()
                 Exit Sub
             End If
 
@@ -189,8 +189,8 @@ Friend NotInheritable Class FtpSession
             StoredPassword = StoreFactory.Store.GetPasswordHash(UserID)
             If StoredPassword = "" Then
                 m_Sck.Send(Broadcaster.LoginFailed, SocketFlags.None)
-                ClosReason = "User not found. User:" + UserID
-                _RestartHost()
+                CloseReason = "User not found. User:" + UserID
+                BeginDisconnect()
                 Exit Sub
             End If
 
@@ -204,8 +204,8 @@ Friend NotInheritable Class FtpSession
                 Do While m_Sck.Available = 0
                     Thread.Sleep(200)
                     If LastSendTime < Now Then
-                        ClosReason = "Timeout"
-                        _RestartHost()
+                        CloseReason = "Timeout"
+                        BeginDisconnect()
                         Exit Sub
                     End If
                 Loop
@@ -215,29 +215,29 @@ Friend NotInheritable Class FtpSession
 
                 If Left(LCase(LoginCmd), 4) <> "pass" Then
                     m_Sck.Send(Broadcaster.LoginFailed, SocketFlags.None)
-                    _RestartHost()
+                    BeginDisconnect()
                     Exit Sub
                 End If
 
                 Password = Mid(LoginCmd, 6)
 
-                If IIf(ServerOptions.PasswordEncrypted, StoreFactory.Store.HashPassword(Password) <> StoredPassword, Password <> "PASSWORD_PLACEHOLDER") Then
-                    IpBlocker.RecordPasswordTry(RMT_IP.Address)
-                    ClosReason = "Login Failed"
+                If IIf(ServerOptions.PasswordEncrypted, StoreFactory.Store.HashPassword(Password) <> StoredPassword, Password <> StoredPassword) Then
+                    IpBlocker.RecordPasswordTry(ClientEndPoint.Address)
+                    CloseReason = "Login Failed"
                     PublishEvent(EventClassEnum.Login_Failed, "UserID:" + UserID + "; WrongPassword", m_LinkID)
                     m_Sck.Send(Broadcaster.LoginFailed, SocketFlags.None)
-                    _RestartHost()
+                    BeginDisconnect()
                     Exit Sub
                 End If
 
                 SysNotice = Broadcaster.LoginOK
             End If
 
-            If Not StoreFactory.Store.LoadAccount(UserID, RMIP, RMUserID, RMPassword, AccountFolder, FileFilter, IsReadOnly, MapDataPort, MaxCount, MaxCountPerIP, BindIP) Then
-                ClosReason = "Cannot read info from database."
+            If Not StoreFactory.Store.LoadAccount(UserID, TargetEndPoint, RMUserID, RMPassword, AccountFolder, FileFilter, IsReadOnly, MapDataPort, MaxCount, MaxCountPerIP, BindIP) Then
+                CloseReason = "Cannot read info from database."
                 PublishEvent(EventClassEnum.Login_Failed, "Cannot read info from database. UserID:" + UserID, m_LinkID)
                 m_Sck.Send(Broadcaster.ServiceError, SocketFlags.None)
-                _RestartHost()
+                BeginDisconnect()
                 Exit Sub
             End If
 
@@ -250,40 +250,40 @@ Friend NotInheritable Class FtpSession
 
             If MaxCount > 0 Then
                 If ServiceHost._userServer.GetCount(UserID) >= MaxCount Then
-                    IpBlocker.RecordLinkTry(RMT_IP.Address)
+                    IpBlocker.RecordLinkTry(ClientEndPoint.Address)
                     Thread.Sleep(1000)
-                    ClosReason = "MaxCount reached."
+                    CloseReason = "MaxCount reached."
                     PublishEvent(EventClassEnum.Login_Limited, "MaxCount reached. UserID:" + UserID, m_LinkID)
                     m_Sck.Send(Broadcaster.MaxCountReached, SocketFlags.None)
-                    _RestartHost()
+                    BeginDisconnect()
                     Exit Sub
                 End If
             End If
 
             If MaxCountPerIP > 0 Then
-                If ServiceHost._userServer.GetCountPerIP(UserID, RMT_IP.Address) >= MaxCountPerIP Then
-                    IpBlocker.RecordLinkTry(RMT_IP.Address)
+                If ServiceHost._userServer.GetCountPerIP(UserID, ClientEndPoint.Address) >= MaxCountPerIP Then
+                    IpBlocker.RecordLinkTry(ClientEndPoint.Address)
                     Thread.Sleep(1000)
-                    ClosReason = "MaxCountPerIP reached."
-                    PublishEvent(EventClassEnum.Login_Limited, "MaxCountPerIP reached. UserID:" + UserID + "; IP:" + RMT_IP.Address.ToString, m_LinkID)
+                    CloseReason = "MaxCountPerIP reached."
+                    PublishEvent(EventClassEnum.Login_Limited, "MaxCountPerIP reached. UserID:" + UserID + "; IP:" + ClientEndPoint.Address.ToString, m_LinkID)
                     m_Sck.Send(Broadcaster.MaxCountPerIPReached, SocketFlags.None)
-                    _RestartHost()
+                    BeginDisconnect()
                     Exit Sub
                 End If
             End If
 
             PublishEvent(EventClassEnum.Login, "UserID:" + UserID, m_LinkID)
-            ServiceHost._userServer.AddUser(m_LinkID, UserID, RMT_IP.Address)
+            ServiceHost._userServer.AddUser(m_LinkID, UserID, ClientEndPoint.Address)
             LoginOK = True
 
             Try
                 m_RMT_Sck = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
                 m_RMT_Sck.Bind(New IPEndPoint(BindIP, 0))
-                m_RMT_Sck.Connect(RMIP)
+                m_RMT_Sck.Connect(TargetEndPoint)
             Catch ex As Exception
-                ClosReason = "Cannot connect to the target server."
+                CloseReason = "Cannot connect to the target server."
                 PublishEvent(EventClassEnum.RemoteConnect_Failed, "Cannot connect to the target server. Server:" + SettingExchange.ServiceIP, m_LinkID)
-                _RestartHost()
+                BeginDisconnect()
                 Exit Sub
             End Try
 
@@ -293,8 +293,8 @@ Friend NotInheritable Class FtpSession
             Do While m_RMT_Sck.Available = 0
                 Thread.Sleep(200)
                 If LastSendTime < Now Then
-                    ClosReason = "Timeout"
-                    _RestartHost()
+                    CloseReason = "Timeout"
+                    BeginDisconnect()
                     Exit Sub
                 End If
             Loop
@@ -303,11 +303,11 @@ Friend NotInheritable Class FtpSession
 
             If RecvLen > 2 Then
                 If Not (ByteBuff(0) = 50 And ByteBuff(1) = 50 And ByteBuff(2) = 48) Then
-                    ClosReason = "Target server response error."
+                    CloseReason = "Target server response error."
                     PublishEvent(EventClassEnum.RemoteConnect_Failed, "Target server response error. Server:" + SettingExchange.ServiceIP, m_LinkID)
                     m_Sck.Send(ByteBuff, RecvLen, SocketFlags.None)
                     Thread.Sleep(200)
-                    _RestartHost()
+                    BeginDisconnect()
                     Exit Sub
                 End If
             End If
@@ -325,8 +325,8 @@ Friend NotInheritable Class FtpSession
             Do While m_RMT_Sck.Available = 0
                 Thread.Sleep(200)
                 If LastSendTime < Now Then
-                    ClosReason = "Timeout"
-                    _RestartHost()
+                    CloseReason = "Timeout"
+                    BeginDisconnect()
                     Exit Sub
                 End If
             Loop
@@ -341,8 +341,8 @@ Friend NotInheritable Class FtpSession
                 Do While m_RMT_Sck.Available = 0
                     Thread.Sleep(200)
                     If LastSendTime < Now Then
-                        ClosReason = "Timeout"
-                        _RestartHost()
+                        CloseReason = "Timeout"
+                        BeginDisconnect()
                         Exit Sub
                     End If
                 Loop
@@ -350,20 +350,20 @@ Friend NotInheritable Class FtpSession
                 RecvLen = m_RMT_Sck.Receive(ByteBuff, Math.Min(8192, m_RMT_Sck.Available), SocketFlags.None)
 
                 If Not (RecvLen > 2 AndAlso ByteBuff(0) = 50 AndAlso ByteBuff(1) = 51 AndAlso ByteBuff(2) = 48) Then
-                    ClosReason = "Target server login failed."
+                    CloseReason = "Target server login failed."
                     PublishEvent(EventClassEnum.RemoteLogin_Failed, "Target server login failed. Server:" + SettingExchange.ServiceIP, m_LinkID)
                     m_Sck.Send(Broadcaster.LoginFailed, SocketFlags.None)
                     Thread.Sleep(200)
-                    _RestartHost()
+                    BeginDisconnect()
                     Exit Sub
                 End If
 
             ElseIf Not (RecvLen > 2 AndAlso ByteBuff(0) = 50 AndAlso ByteBuff(1) = 51 AndAlso ByteBuff(2) = 48) Then
-                ClosReason = "Target server login failed."
+                CloseReason = "Target server login failed."
                 PublishEvent(EventClassEnum.RemoteLogin_Failed, "Target server login failed. Server:" + SettingExchange.ServiceIP, m_LinkID)
                 m_Sck.Send(Broadcaster.LoginFailed, SocketFlags.None)
                 Thread.Sleep(200)
-                _RestartHost()
+                BeginDisconnect()
                 Exit Sub
             End If
 
@@ -383,8 +383,8 @@ Friend NotInheritable Class FtpSession
             Do While m_RMT_Sck.Available = 0
                 Thread.Sleep(200)
                 If LastSendTime < Now Then
-                    ClosReason = "Timeout"
-                    _RestartHost()
+                    CloseReason = "Timeout"
+                    BeginDisconnect()
                     Exit Sub
                 End If
             Loop
@@ -394,8 +394,8 @@ Friend NotInheritable Class FtpSession
             If Not (RecvLen > 2 AndAlso ByteBuff(0) = 50 AndAlso ByteBuff(1) = 53 AndAlso ByteBuff(2) = 48) Then
                 m_Sck.Send(Broadcaster.ServiceError, SocketFlags.None)
                 Thread.Sleep(200)
-                ClosReason = "Target server response error."
-                _RestartHost()
+                CloseReason = "Target server response error."
+                BeginDisconnect()
                 Exit Sub
             End If
             CurrentDir = AccountFolder
@@ -412,7 +412,7 @@ Friend NotInheritable Class FtpSession
 
                     If RecvLen > 2 AndAlso ByteBuff(0) = 50 AndAlso ByteBuff(1) = 53 AndAlso ByteBuff(2) = 48 Then
                         If PendingDir <> "" Then
-                            CurrentDir = PathUtils.ResolveWildcardPath(PendingDir & "/", AccountFolder, CurrentDir)
+                            CurrentDir = PathUtils.ResolveUserPath(PendingDir & "/", AccountFolder, CurrentDir)
                         End If
                         RecvLen = Broadcaster.CwdOK.Length
                         Array.Copy(Broadcaster.CwdOK, ByteBuff, RecvLen)
@@ -434,8 +434,8 @@ Friend NotInheritable Class FtpSession
                             Do While m_RMT_Sck.Available = 0
                                 Thread.Sleep(200)
                                 If LastSendTime < Now Then
-                                    ClosReason = "Timeout"
-                                    _RestartHost()
+                                    CloseReason = "Timeout"
+                                    BeginDisconnect()
                                     Exit Sub
                                 End If
                             Loop
@@ -445,8 +445,8 @@ Friend NotInheritable Class FtpSession
                             If Not (RecvLen > 2 AndAlso ByteBuff(0) = 50 AndAlso ByteBuff(1) = 53 AndAlso ByteBuff(2) = 48) Then
                                 m_Sck.Send(Broadcaster.ServiceError, SocketFlags.None)
                                 Thread.Sleep(200)
-                                ClosReason = "Target server response error."
-                                _RestartHost()
+                                CloseReason = "Target server response error."
+                                BeginDisconnect()
                                 Exit Sub
                             End If
 
@@ -483,22 +483,22 @@ Friend NotInheritable Class FtpSession
                             StartPos = PasvReply.IndexOf("(") + 1
                             EndPos = PasvReply.IndexOf(")", StartPos)
 
-                            If objRD IsNot Nothing Then
-                                objRD.Stop()
+                            If DataLink IsNot Nothing Then
+                                DataLink.Stop()
                             End If
 
-                            objRD = New PassiveListener
-                            PasvEP = objRD.Start()
+                            DataLink = New PassiveListener
+                            PasvEP = DataLink.Start()
 
-                            If objRD.Connect(IpEndPointHelper.ParseEndPoint(PasvReply.Substring(StartPos, EndPos - StartPos), CType(m_RMT_Sck.RemoteEndPoint, IPEndPoint)), CType(m_RMT_Sck.LocalEndPoint, IPEndPoint)) Then
+                            If DataLink.Connect(IpEndPointHelper.ParseEndPoint(PasvReply.Substring(StartPos, EndPos - StartPos), CType(m_RMT_Sck.RemoteEndPoint, IPEndPoint)), CType(m_RMT_Sck.LocalEndPoint, IPEndPoint)) Then
                                 CmdLine = "227 Entering Passive Mode (" + IpEndPointHelper.FormatEndPoint(PasvEP, SettingExchange.ServiceIP, CType(m_Sck.LocalEndPoint, IPEndPoint)) + ")." + vbCrLf
                                 PasvBuff = Encoding.Default.GetBytes(CmdLine)
                                 RecvLen = PasvBuff.Length
                                 Array.Copy(PasvBuff, ByteBuff, RecvLen)
                                 PasvBuff = Nothing
                             Else
-                                objRD.Stop()
-                                objRD = Nothing
+                                DataLink.Stop()
+                                DataLink = Nothing
                                 m_Sck.Send(Broadcaster.DataLinkFailed, Broadcaster.DataLinkFailed.Length, SocketFlags.None)
                                 GoTo NextLoop
                             End If
@@ -513,8 +513,8 @@ Friend NotInheritable Class FtpSession
                     IsBusy = True
                     If ServerPollCount >= 1 Then
                         RMT_IsClose = True
-                        ClosReason = "Server side link closed."
-                        _RestartHost()
+                        CloseReason = "Server side link closed."
+                        BeginDisconnect()
                         Exit Sub
                     End If
                     ServerPollCount += 1
@@ -530,8 +530,8 @@ Friend NotInheritable Class FtpSession
                         IsBusy = True
                         If ClientPollCount >= 1 Then
                             IsCloseLink = True
-                            ClosReason = "Client side link closed."
-                            _RestartHost()
+                            CloseReason = "Client side link closed."
+                            BeginDisconnect()
                             Exit Sub
                         End If
                         ClientPollCount += 1
@@ -571,10 +571,10 @@ Friend NotInheritable Class FtpSession
 
                     ElseIf LowerCmd = "quit" OrElse LowerCmd = "abor" Then
                         m_RMT_Sck.Send(ByteBuff, RecvLen, SocketFlags.None)
-                        ClosReason = "User Quit"
+                        CloseReason = "User Quit"
                         IsCloseLink = True
                         RMT_IsClose = True
-                        _RestartHost()
+                        BeginDisconnect()
                         Exit Sub
 
                     Else
@@ -593,16 +593,16 @@ Friend NotInheritable Class FtpSession
 
                             ClientEP = IpEndPointHelper.ParseEndPoint(Mid(CmdLine, 6), CType(m_Sck.RemoteEndPoint, IPEndPoint))
 
-                            If objRD IsNot Nothing Then
-                                objRD.Stop()
+                            If DataLink IsNot Nothing Then
+                                DataLink.Stop()
                             End If
 
-                            objRD = New PassiveListener
-                            PortEP = objRD.Start()
+                            DataLink = New PassiveListener
+                            PortEP = DataLink.Start()
 
-                            If Not objRD.Connect(ClientEP, CType(m_RMT_Sck.LocalEndPoint, IPEndPoint)) Then
-                                objRD.Stop()
-                                objRD = Nothing
+                            If Not DataLink.Connect(ClientEP, CType(m_RMT_Sck.LocalEndPoint, IPEndPoint)) Then
+                                DataLink.Stop()
+                                DataLink = Nothing
                                 m_Sck.Send(Broadcaster.DataLinkFailed, Broadcaster.DataLinkFailed.Length, SocketFlags.None)
                                 GoTo NextLoop
                             End If
@@ -622,10 +622,10 @@ Friend NotInheritable Class FtpSession
                                 GoTo NextLoop
                             End If
 
-                            NewPath = PathUtils.ResolveWildcardPath(Mid(CmdLine, 5), AccountFolder, CurrentDir)
+                            NewPath = PathUtils.ResolveUserPath(Mid(CmdLine, 5), AccountFolder, CurrentDir)
                             If NewPath = "*" Then
-                                ClosReason = "Directory converting error."
-                                _RestartHost()
+                                CloseReason = "Directory converting error."
+                                BeginDisconnect()
                                 Exit Sub
                             End If
 
@@ -668,10 +668,10 @@ Friend NotInheritable Class FtpSession
 
                             ' SITE CHMOD mode path
                             ModeAndPath = Split(Trim(Mid(CmdLine, 12)) & " ", " ", 2)
-                            NewPath = PathUtils.ResolveWildcardPath(ModeAndPath(1), AccountFolder, CurrentDir)
+                            NewPath = PathUtils.ResolveUserPath(ModeAndPath(1), AccountFolder, CurrentDir)
                             If NewPath = "*" Then
-                                ClosReason = "Directory converting error."
-                                _RestartHost()
+                                CloseReason = "Directory converting error."
+                                BeginDisconnect()
                                 Exit Sub
                             End If
 
@@ -690,10 +690,10 @@ Friend NotInheritable Class FtpSession
                                 GoTo NextLoop
                             End If
 
-                            NewPath = PathUtils.ResolveWildcardPath(Mid(CmdLine, 6), AccountFolder, CurrentDir)
+                            NewPath = PathUtils.ResolveUserPath(Mid(CmdLine, 6), AccountFolder, CurrentDir)
                             If NewPath = "*" Then
-                                ClosReason = "Directory converting error."
-                                _RestartHost()
+                                CloseReason = "Directory converting error."
+                                BeginDisconnect()
                                 Exit Sub
                             End If
 
@@ -721,11 +721,11 @@ NextLoop:
             Loop
 
         Catch ex As Exception
-            _RestartHost()
+            BeginDisconnect()
         Finally
-            If objRD IsNot Nothing Then
-                objRD.Stop()
-                objRD = Nothing
+            If DataLink IsNot Nothing Then
+                DataLink.Stop()
+                DataLink = Nothing
             End If
         End Try
 
@@ -741,13 +741,13 @@ NextLoop:
         Return m_Sck.Receive(ByteBuff, If(LineEnd < 0, Length, LineEnd + 1), SocketFlags.None)
     End Function
 
-    Private Sub objRD_Closed() Handles objRD.Closed
-        objRD = Nothing
+    Private Sub DataLink_Closed() Handles DataLink.Closed
+        DataLink = Nothing
     End Sub
 
-    Private Sub objRD_Failed() Handles objRD.Failed
-        objRD.Stop()
-        objRD = Nothing
+    Private Sub DataLink_Failed() Handles DataLink.Failed
+        DataLink.Stop()
+        DataLink = Nothing
     End Sub
 
 End Class
