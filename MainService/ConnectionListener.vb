@@ -7,7 +7,7 @@ Imports System.Net
 Friend NotInheritable Class ConnectionListener
     Private Listener As TcpListener
     Friend _clients As Dictionary(Of Guid, FtpSession)
-    Private RecieveThread As Threading.Thread
+    Private ListenThread As Threading.Thread
 
     ''' <summary>
     ''' EP is ByRef: if its port is busy, a system-chosen port is used, saved to settings and
@@ -47,21 +47,21 @@ Friend NotInheritable Class ConnectionListener
         _clients = New Dictionary(Of Guid, FtpSession)
 
         'Thread
-        RecieveThread = New Threading.Thread(AddressOf ListenTask)
+        ListenThread = New Threading.Thread(AddressOf ListenTask)
         ' Background, so this thread does not keep the process alive.
-        RecieveThread.IsBackground = True
-        RecieveThread.Priority = Threading.ThreadPriority.Highest
-        RecieveThread.Start()
+        ListenThread.IsBackground = True
+        ListenThread.Priority = Threading.ThreadPriority.Highest
+        ListenThread.Start()
         Return True
     End Function
 
     Public Sub Shutdown()
         Try
-            RecieveThread.Abort()
+            ListenThread.Abort()
 
             Listener.Stop()
             Listener = Nothing
-            RecieveThread = Nothing
+            ListenThread = Nothing
 
             'close all clients
             Dim Key() As Guid
@@ -102,7 +102,7 @@ Friend NotInheritable Class ConnectionListener
         Dim Socket As Socket
         Dim RemoteEndPoint As IPEndPoint
         Dim LinkID As Guid
-        Dim Network As FtpSession
+        Dim Session As FtpSession
         While True
             Try
                 ' Polls Pending every 200 ms instead of blocking in AcceptSocket.
@@ -126,12 +126,12 @@ Friend NotInheritable Class ConnectionListener
 
                 LinkID = System.Guid.NewGuid()
 
-                Network = New FtpSession(_clients, Socket, LinkID)
+                Session = New FtpSession(_clients, Socket, LinkID)
                 ' The session is in _clients before Start runs.
                 SyncLock _clients
-                    _clients.Add(LinkID, Network)
+                    _clients.Add(LinkID, Session)
                 End SyncLock
-                Network.Start()
+                Session.Start()
             Catch ex As Exception
                 ' An error on one connection is dropped and listening goes on.
                 Continue While

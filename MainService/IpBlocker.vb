@@ -17,10 +17,10 @@ Module IpBlocker
     Public PasswordAttempts As Dictionary(Of IPAddress, Queue(Of Date))
     Public LinkAttempts As Dictionary(Of IPAddress, Queue(Of Date))
     ''' <summary>
-    ''' This is the next time HandlerQueue may do a pass. Passes run at most once every 60
+    ''' This is the next time RemoveExpired may do a pass. Passes run at most once every 60
     ''' seconds unless forced.
     ''' </summary>
-    Private Today As Date = Now
+    Private NextPass As Date = Now
 
     ''' <summary>
     ''' Increase try password count
@@ -40,7 +40,7 @@ Module IpBlocker
             '--- Insert to Queue
             PasswordAttempts(IP).Enqueue(Now.AddSeconds(SettingExchange.Block_TryPassword_MinTime))
             ' The check below runs after pruning, but pruning runs at most once a minute.
-            HandlerQueue()
+            RemoveExpired()
 
             '--- Check if reach limit then add to block list
             If PasswordAttempts(IP).Count > SettingExchange.Block_TryPassword_MaxTries Then
@@ -69,7 +69,7 @@ Module IpBlocker
             If Not LinkAttempts.ContainsKey(IP) Then LinkAttempts.Add(IP, New Queue(Of Date))
             '--- Insert to Queue
             LinkAttempts(IP).Enqueue(Now.AddSeconds(SettingExchange.Block_TryLink_MinTime))
-            HandlerQueue()
+            RemoveExpired()
 
             '--- Check if reach limit then add to block list
             If LinkAttempts(IP).Count > SettingExchange.Block_TryLink_MaxTries Then
@@ -86,7 +86,7 @@ Module IpBlocker
     ''' <param name="IP"></param>
     ''' <returns></returns>
     Public Function IsBlocked(IP As IPAddress) As Boolean
-        HandlerQueue()
+        RemoveExpired()
         If PasswordBlockedUntil.ContainsKey(IP) OrElse LinkBlockedUntil.ContainsKey(IP) Then Return True
         Return False
     End Function
@@ -94,14 +94,14 @@ Module IpBlocker
     ''' With ForceClear, the pass runs at once and the 60 second timer restarts from now. Empty
     ''' queues are then kept rather than removed.
     ''' </summary>
-    Private Sub HandlerQueue(Optional ForceClear As Boolean = False)
+    Private Sub RemoveExpired(Optional ForceClear As Boolean = False)
         Try
             '--- Wait for next 60 sec
-            If Now > Today OrElse ForceClear Then
-                If ForceClear = True OrElse Today = Date.MaxValue Then
-                    Today = Now
+            If Now > NextPass OrElse ForceClear Then
+                If ForceClear = True OrElse NextPass = Date.MaxValue Then
+                    NextPass = Now
                 End If
-                Today = Today.AddSeconds(60)
+                NextPass = NextPass.AddSeconds(60)
             Else
                 Return
             End If
@@ -188,7 +188,7 @@ Module IpBlocker
     Public Function GetTempBlocks() As ListOfTempBlock
         ' Forcing a pass makes the returned list reflect expiries as of now, not as of the
         ' last timed pass.
-        HandlerQueue(True)
+        RemoveExpired(True)
         '---
         Dim Rs As New ListOfTempBlock
         If PasswordBlockedUntil.Count <> 0 Then
@@ -224,7 +224,7 @@ Module IpBlocker
     Public Sub Unblock(IP As IPAddress)
         ' The forced pass first clears attempt history for blocked addresses, so an unblocked
         ' address starts with no counted tries.
-        HandlerQueue(True)
+        RemoveExpired(True)
         If PasswordBlockedUntil.ContainsKey(IP) Then
             PasswordBlockedUntil.Remove(IP)
         End If

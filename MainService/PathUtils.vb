@@ -58,41 +58,41 @@ Module PathUtils
     '''     a path without "/" and ".." is returned as it is
     '''     if the result is not under UserRoot then return All Star "*"
     ''' </summary>
-    Friend Function ResolveWildcardPath(mStringInput As String, UserRoot As String, subFolderOfUserRoot As String) As String
+    Friend Function ResolveUserPath(ClientPath As String, UserRoot As String, subFolderOfUserRoot As String) As String
         Dim PathResultTail As String = ""
         Dim Path As String
 
         ' With input "-l -a x", the tail is "-l -a " and the path is "x". If nothing follows
         ' the options, the whole input is returned unchanged.
-        mStringInput = Trim(mStringInput)
+        ClientPath = Trim(ClientPath)
         '--- Options before the path. Eg: -la /folder1
-        If mStringInput.StartsWith("-") Then
+        If ClientPath.StartsWith("-") Then
             Dim iIndex As Integer = 0
             While True
-                iIndex = mStringInput.IndexOf(" ", iIndex)
-                If iIndex = -1 Then Return mStringInput
-                If mStringInput.Length <= iIndex + 1 Then Return mStringInput
-                If mStringInput.Substring(iIndex + 1, 1) <> "-" Then Exit While
+                iIndex = ClientPath.IndexOf(" ", iIndex)
+                If iIndex = -1 Then Return ClientPath
+                If ClientPath.Length <= iIndex + 1 Then Return ClientPath
+                If ClientPath.Substring(iIndex + 1, 1) <> "-" Then Exit While
                 iIndex += 1
             End While
-            PathResultTail = mStringInput.Substring(0, iIndex + 1)
-            mStringInput = mStringInput.Substring(iIndex + 1)
+            PathResultTail = ClientPath.Substring(0, iIndex + 1)
+            ClientPath = ClientPath.Substring(iIndex + 1)
         End If
 
-        mStringInput = Replace(mStringInput, "\", "/")
+        ClientPath = Replace(ClientPath, "\", "/")
         ' Each Replace keeps the length only when the text holds no "/" and no "..". Such
         ' plain names are returned without any root check.
-        If Replace(mStringInput, "/", "//").Length = mStringInput.Length AndAlso
-            Replace(mStringInput, "..", "...").Length = mStringInput.Length Then
-            Return mStringInput
+        If Replace(ClientPath, "/", "//").Length = ClientPath.Length AndAlso
+            Replace(ClientPath, "..", "...").Length = ClientPath.Length Then
+            Return ClientPath
         End If
 
-        Dim FirstChar As String = Left(mStringInput, 1)
-        If mStringInput = "/" Then Return PathResultTail & UserRoot
+        Dim FirstChar As String = Left(ClientPath, 1)
+        If ClientPath = "/" Then Return PathResultTail & UserRoot
         If FirstChar = "/" Then
-            Path = NormalizePath(UserRoot & mStringInput)
+            Path = NormalizePath(UserRoot & ClientPath)
         Else
-            Path = NormalizePath(subFolderOfUserRoot & "/" & mStringInput)
+            Path = NormalizePath(subFolderOfUserRoot & "/" & ClientPath)
         End If
         ' A "*" from NormalizePath also fails this prefix test and stays "*". The prefix must end
         ' at a "/", so "/home2" is not under "/home".
@@ -127,17 +127,17 @@ Module PathUtils
     End Function
 
     ''' <summary>
-    '''     Remove @lenFromBegin char in string and start the rest with "/". Eg: /folder1/folder2 -> /folder2 @lenFromBegin = 8
-    '''     if lenFromBegin bigger than length then return All Star "*"
+    '''     Remove @RootLength char in string and start the rest with "/". Eg: /folder1/folder2 -> /folder2 @RootLength = 8
+    '''     if RootLength bigger than length then return All Star "*"
     ''' </summary>
-    Friend Function GetPathSuffix(mStringPathInput As String, lenFromBegin As Integer) As String
-        If mStringPathInput.Length < lenFromBegin Then
+    Friend Function GetPathSuffix(FullPath As String, RootLength As Integer) As String
+        If FullPath.Length < RootLength Then
             Return "*"
         Else
             ' With "/folder1/folder2" and 8, Mid gives "/folder2", and the doubled slash is
-            ' collapsed. When lenFromBegin equals the length, the result is "/".
-            Dim mResult = "/" & Mid(mStringPathInput, lenFromBegin + 1)
-            Return Replace(mResult, "//", "/")
+            ' collapsed. When RootLength equals the length, the result is "/".
+            Dim Suffix = "/" & Mid(FullPath, RootLength + 1)
+            Return Replace(Suffix, "//", "/")
         End If
     End Function
 

@@ -2,7 +2,7 @@ Friend Module ServiceHost
     Public _connectionListener As ConnectionListener
     Public _userServer As UserCount
     Public _lastResetDate As DateTime
-    Private NetWorkThread As Threading.Thread
+    Private DailyResetThread As Threading.Thread
 
     ''' <summary>
     ''' Setup errors return False before the reset thread exists, so there is no thread to stop.
@@ -23,15 +23,15 @@ Friend Module ServiceHost
 
 
         'Make daily reset thread
-        NetWorkThread = New Threading.Thread(AddressOf NetworkTask)
-        NetWorkThread.Start()
+        DailyResetThread = New Threading.Thread(AddressOf DailyResetTask)
+        DailyResetThread.Start()
 
         'Start
         If _connectionListener.TryListen(New Net.IPEndPoint(Net.IPAddress.Any, SettingExchange.ServicePort)) = False Then
             _userServer.Close()
 
-            NetWorkThread.Abort()
-            NetWorkThread = Nothing
+            DailyResetThread.Abort()
+            DailyResetThread = Nothing
             _connectionListener = Nothing
             _userServer = Nothing
 
@@ -47,9 +47,9 @@ Friend Module ServiceHost
         _userServer.Close()
 
         'terminate thread and reset
-        If NetWorkThread IsNot Nothing Then
-            NetWorkThread.Abort()
-            NetWorkThread = Nothing
+        If DailyResetThread IsNot Nothing Then
+            DailyResetThread.Abort()
+            DailyResetThread = Nothing
         End If
         If _connectionListener IsNot Nothing Then
             _connectionListener.Shutdown()
@@ -59,7 +59,7 @@ Friend Module ServiceHost
         _userServer = Nothing
     End Sub
 
-    Private Sub NetworkTask()
+    Private Sub DailyResetTask()
         'daily reset
         Dim LoopMinutes As Integer = 0
         ' Checked about hourly: 60 sleeps of 60000 ms, so a reload can come up to an hour after

@@ -8,30 +8,30 @@ Imports System.Threading
 Public NotInheritable Class UserCount
     Public Users As New Dictionary(Of Guid, UserInfoStructure)
     Private UserNameCount As New Dictionary(Of String, CountClass)
-    Private MaintananceThread As Thread
-    Private MaintananceQueue As New Queue(Of Guid)
+    Private MaintenanceThread As Thread
+    Private MaintenanceQueue As New Queue(Of Guid)
 
     Public Sub Start()
-        MaintananceThread = New Thread(AddressOf Maintanance)
-        MaintananceThread.Start()
+        MaintenanceThread = New Thread(AddressOf Maintenance)
+        MaintenanceThread.Start()
     End Sub
 
     Public Sub Close()
-        ' Maintanance loops without end, so this abort is what stops it.
-        MaintananceThread.Abort()
-        MaintananceThread = Nothing
+        ' Maintenance loops without end, so this abort is what stops it.
+        MaintenanceThread.Abort()
+        MaintenanceThread = Nothing
         SyncLock Users
             Users.Clear()
             UserNameCount.Clear()
         End SyncLock
     End Sub
 
-    Private Sub Maintanance()
+    Private Sub Maintenance()
         Do
-            If MaintananceQueue.Count <> 0 Then
+            If MaintenanceQueue.Count <> 0 Then
                 Try
                     SyncLock Users
-                        Dim FirstID As Guid = MaintananceQueue.Dequeue
+                        Dim FirstID As Guid = MaintenanceQueue.Dequeue
                         If Users.ContainsKey(FirstID) Then
                             Dim InfoToRemove As UserInfoStructure = Users(FirstID)
                             If UserNameCount.ContainsKey(InfoToRemove.Name) Then
@@ -73,7 +73,7 @@ Public NotInheritable Class UserCount
         ' Queued for the maintenance thread, which repeats this removal only while the ID is still
         ' in Users.
         SyncLock Users
-            MaintananceQueue.Enqueue(ID)
+            MaintenanceQueue.Enqueue(ID)
             If Users.ContainsKey(ID) Then
                 Dim InfoToRemove As UserInfoStructure = Users(ID)
                 If UserNameCount.ContainsKey(InfoToRemove.Name) Then
