@@ -90,16 +90,16 @@ Partial Public Class MainForm
         Text_UserRemoteIP.Text = String.Empty
         Check_UserAnonymous.Checked = True
         PasswordHashed = New StringBuilder().Append("="c, 24).ToString()
-        Numeric_UserRemotePort.Value = New Decimal(21)
-        Text_UserRemotePath.Text = "/"
+        Numeric_UserRemotePort.Value = INT_FTPPORT
+        Text_UserRemotePath.Text = STR_HomePath
         Text_UserRemoteAccount.Text = String.Empty
         Text_UserRemotePassword.Text = String.Empty
         Text_LocalIP.Text = "0.0.0.0"
         Check_UserEnabled.Checked = True
         Check_UserReadonly.Checked = False
         Text_UserLimitedExt.Text = STR_LIMITEDEXT
-        Numeric_UserMaxCount.Value = System.Convert.ToDecimal(0)
-        Numeric_UserMaxCountPerIP.Value = System.Convert.ToDecimal(0)
+        Numeric_UserMaxCount.Value = 0
+        Numeric_UserMaxCountPerIP.Value = 0
         Check_UserNeedRedirect.Checked = True
 
         ' scroll
@@ -124,19 +124,19 @@ Partial Public Class MainForm
         UserList.Clear()
         SelectedUser = ""
 
-        Dim ups As DataSet = Nothing
+        Dim UserData As DataSet = Nothing
         Try
-            ups = RemotingObject.DB_Read()
+            UserData = RemotingObject.DB_Read()
         Catch ex As Exception
             MsgBox(STR_ErrorInRemoting)
             End
         End Try
 
-        If ups Is Nothing OrElse ups.Tables(0).Rows.Count = 0 Then
+        If UserData Is Nothing OrElse UserData.Tables(0).Rows.Count = 0 Then
             Return
         End If
 
-        For Each row As DataRow In ups.Tables(0).Rows
+        For Each row As DataRow In UserData.Tables(0).Rows
             Dim us As New UserStructure
             With us
                 .PasswordHashed = row("PasswordHashed").ToString
@@ -425,17 +425,17 @@ Partial Public Class MainForm
     Private Sub Link_BlockTRefresh_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles Link_BlockTRefresh.LinkClicked
         List_BlockT.Items.Clear()
 
-        Dim x As System.Collections.Generic.List(Of StructureModule.TempBlockItemStructure) = Nothing
+        Dim TempBlocks As System.Collections.Generic.List(Of StructureModule.TempBlockItemStructure) = Nothing
         Try
-            x = RemotingObject.Block_Get_Temp
+            TempBlocks = RemotingObject.Block_Get_Temp
         Catch
             MsgBox(STR_ErrorInRemoting)
             End
         End Try
 
-        If x Is Nothing Then Return
+        If TempBlocks Is Nothing Then Return
 
-        For Each i As StructureModule.TempBlockItemStructure In x
+        For Each i As StructureModule.TempBlockItemStructure In TempBlocks
             Dim lvi As New System.Windows.Forms.ListViewItem(New String() {i.IP.ToString, i.UnblockTime.ToString("HH:mm:ss")})
             List_BlockT.Items.Add(lvi)
         Next i
@@ -465,21 +465,21 @@ Partial Public Class MainForm
     Private Sub Link_BlockGetSettings_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles Link_BlockGetSettings.LinkClicked
         Try
             With RemotingObject
-                Dim v1 As Integer = Numeric_TryLink_MaxTries.Value
-                Dim v2 As Integer = Numeric_TryLink_MinTime.Value
-                Dim v3 As Integer = Numeric_TryLink_BlockTime.Value
-                Dim v4 As Integer = Numeric_TryPassword_MaxTries.Value
-                Dim v5 As Integer = Numeric_TryPassword_MinTime.Value
-                Dim v6 As Integer = Numeric_TryPassword_BlockTime.Value
+                Dim TryLinkMaxTries As Integer = Numeric_TryLink_MaxTries.Value
+                Dim TryLinkMinTime As Integer = Numeric_TryLink_MinTime.Value
+                Dim TryLinkBlockTime As Integer = Numeric_TryLink_BlockTime.Value
+                Dim TryPasswordMaxTries As Integer = Numeric_TryPassword_MaxTries.Value
+                Dim TryPasswordMinTime As Integer = Numeric_TryPassword_MinTime.Value
+                Dim TryPasswordBlockTime As Integer = Numeric_TryPassword_BlockTime.Value
 
-                .Block_Setting_Get(v1, v2, v3, v4, v5, v6)
+                .Block_Setting_Get(TryLinkMaxTries, TryLinkMinTime, TryLinkBlockTime, TryPasswordMaxTries, TryPasswordMinTime, TryPasswordBlockTime)
 
-                Numeric_TryPassword_BlockTime.Value = v6
-                Numeric_TryPassword_MinTime.Value = v5
-                Numeric_TryPassword_MaxTries.Value = v4
-                Numeric_TryLink_BlockTime.Value = v3
-                Numeric_TryLink_MinTime.Value = v2
-                Numeric_TryLink_MaxTries.Value = v1
+                Numeric_TryPassword_BlockTime.Value = TryPasswordBlockTime
+                Numeric_TryPassword_MinTime.Value = TryPasswordMinTime
+                Numeric_TryPassword_MaxTries.Value = TryPasswordMaxTries
+                Numeric_TryLink_BlockTime.Value = TryLinkBlockTime
+                Numeric_TryLink_MinTime.Value = TryLinkMinTime
+                Numeric_TryLink_MaxTries.Value = TryLinkMaxTries
             End With
         Catch
             MsgBox(STR_ErrorInRemoting)
